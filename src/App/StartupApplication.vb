@@ -72,7 +72,7 @@ Namespace App
         End Function
 
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = New FormMain()
+            Me.MainForm = New CabineTRACK_Host_App.frmMain()
         End Sub
 
         Protected Overrides Sub OnCreateSplashScreen()

@@ -1,3 +1,4 @@
+Imports RenleTro
 Imports RenleTro.Logger
 
 Namespace CabineTRACK_Host_App
@@ -54,7 +55,7 @@ Public Class DBEventLogger
                     If DBMan IsNot Nothing Then
                         If DBMan.IsConnected Then
                             ' Ok, see if there's a valid logger entry
-                            If DBMan.GenerateLogEntry(Timestamp, Level.ToString, String.Format(Fmt, Params)) Then ReturnCode = True
+                            If DBMan.LogEvent(Timestamp, Level.ToString, String.Format(Fmt, Params)) Then ReturnCode = True
                         End If
                     End If
 

@@ -40,7 +40,7 @@ Public Class DBManager2
 
         ' Trace output is written whatever the database result, but only while the current time is
         ' before RFIDTraceEndDate.
-        If Date.Compare(DateTime.Now, App.Configuration.RFIDTraceEndDate) < 0 Then
+        If Date.Compare(DateTime.Now, App.Configuration.RFIDExportBackupLogStopTime) < 0 Then
             WriteRFIDExportToTraceFile(RFIDExport)
         End If
 
@@ -80,7 +80,7 @@ Public Class DBManager2
                 DBOK = (ExecuteNonQuery(Query) = 1)
             End If
         Catch Ex As Exception
-            LogWriter.Log(LogLevel.Error, "InsertRFIDExportRecord: {0}", Ex)
+            Log(LogLevel.Error, "InsertRFIDExportRecord: {0}", Ex)
         End Try
 
         ' If the database is disabled, the built insert statement is written to the file as it
@@ -104,7 +104,7 @@ Public Class DBManager2
     Private Function isDBEnabled() As Boolean
         If Not DBManagerInstance.IsEnabled Then
             If (doLoadedDBInsert) Then
-                LogWriter.Log(LogLevel.Info, "DB access disabled")
+                Log(LogLevel.Info, "DB access disabled")
             End If
             doLoadedDBInsert = False
         Else
@@ -132,12 +132,14 @@ Public Class DBManager2
             End Using
         Catch ex As Exception
             ' If the database and this write both fail, the record is kept nowhere.
-            LogWriter.Log(LogLevel.Debug, "WriteRFIDExportToFile: Exception: " & ex.Message)
+            Log(LogLevel.Debug, "WriteRFIDExportToFile: Exception: " & ex.Message)
         End Try
     End Sub
 #End Region
 
 #Region "Private valuables"
+    ''' <summary>The export insert; {0} takes the 16 values in the order that InsertRFIDExportRecord builds them.</summary>
+    Private Const InsertRFIDExportStatement As String = "INSERT INTO RFIDExport (MfrCode, PlantCode, StationId, ShiftDate, Shift, SerialNumber, TimeStamp, RecordType, ReadLocation, ItemNumber, GroupId, Code1, Code2, Flag1, UserId, SentDate) VALUES ({0})"
     Private doLoadedDBInsert As Boolean
     Private ReadOnly RFIDExportLogPath As String
     Private Shared DBManagerInstance As DBManager2 = New DBManager2()

@@ -229,5 +229,64 @@ Public Class DataSnapshotManager
     End Function    ' --[ End Get Table Snapshots ]-------------------------------------------
 
 
+    ' --[ Get Table Snapshot ]--------------------------------------------------------------------------'
+    ''' <summary>
+    ''' Replaces the destination table's rows with the source table's rows, column by column by
+    ''' name (columns that only one side has are left out). False, logged, when either table is
+    ''' missing or a statement fails.
+    ''' </summary>
+    Protected Function GetTableSnapshot(ByVal SrcConn As SqlClient.SqlConnection, ByVal DstConn As SqlClient.SqlConnection, ByVal TableName As String) As Boolean
+        Dim QuotedName As String = "[" & TableName.Replace("]", "]]") & "]"
+        Try
+            Dim DstColumns As New List(Of String)
+            Using DstCmd As New SqlClient.SqlCommand("SELECT * FROM " & QuotedName & " WHERE 1 = 0", DstConn)
+                Using Reader As SqlClient.SqlDataReader = DstCmd.ExecuteReader()
+                    For i As Integer = 0 To Reader.FieldCount - 1
+                        DstColumns.Add(Reader.GetName(i))
+                    Next
+                End Using
+            End Using
+
+            Dim Columns As New List(Of String)
+            Dim Rows As New List(Of Object())
+            Using SrcCmd As New SqlClient.SqlCommand("SELECT * FROM " & QuotedName, SrcConn)
+                Using Reader As SqlClient.SqlDataReader = SrcCmd.ExecuteReader()
+                    For i As Integer = 0 To Reader.FieldCount - 1
+                        Columns.Add(Reader.GetName(i))
+                    Next
+                    While Reader.Read()
+                        Dim Values(Reader.FieldCount - 1) As Object
+                        Reader.GetValues(Values)
+                        Rows.Add(Values)
+                    End While
+                End Using
+            End Using
+
+            Dim Copied As List(Of Integer) = Enumerable.Range(0, Columns.Count).Where(Function(i) DstColumns.Contains(Columns(i), StringComparer.OrdinalIgnoreCase)).ToList()
+            Dim InsertSql As String = String.Format("INSERT INTO {0} ({1}) VALUES ({2})", QuotedName,
+                                                    String.Join(", ", Copied.Select(Function(i) "[" & Columns(i) & "]")),
+                                                    String.Join(", ", Copied.Select(Function(i) "@p" & i)))
+
+            Using DeleteCmd As New SqlClient.SqlCommand("DELETE FROM " & QuotedName, DstConn)
+                DeleteCmd.ExecuteNonQuery()
+            End Using
+            For Each Row As Object() In Rows
+                Using InsertCmd As New SqlClient.SqlCommand(InsertSql, DstConn)
+                    For Each i As Integer In Copied
+                        InsertCmd.Parameters.AddWithValue("@p" & i, Row(i))
+                    Next
+                    InsertCmd.ExecuteNonQuery()
+                End Using
+            Next
+
+            Log(LogLevel.Info, "Table snapshot: {0} rows of {1} copied.", Rows.Count, TableName)
+            Return True
+        Catch ex As Exception
+            Log(LogLevel.Minimal, "TABLE SNAPSHOT ERROR:  Error copying table {0}, {1}", TableName, ex.Message)
+            Return False
+        End Try
+    End Function
+
+
 End Class
 End Namespace

@@ -7,7 +7,7 @@ Namespace CabineTRACK_Host_App
 Public Class EmailSender
     Public Shared ReadOnly Property IsEnabled As Boolean
         Get
-            Return App.Configuration.EmailEnabled
+            Return App.Configuration.Email_Enabled
         End Get
     End Property
 
@@ -21,12 +21,12 @@ Public Class EmailSender
         Try
             ' Configuration values are captured at queue time, so later changes do not affect this
             ' mail.
-            Dim job As MailJob = New MailJob(App.Configuration.EmailServer, App.Configuration.EmailFromAddress, App.Configuration.EmailRecipient, App.Configuration.EmailSubject, Body)
+            Dim job As MailJob = New MailJob(App.Configuration.Email_SMTPServerName, App.Configuration.Email_FromAddress, App.Configuration.Email_ToAddress, App.Configuration.Email_Subject, Body)
 
             ThreadPool.QueueUserWorkItem(New WaitCallback(AddressOf EmailSender.SendMail), job)
             Return True
         Catch ex As Exception
-            LogWriter.Log(LogLevel.Error, "SendNotification: Exception: {0}", ex)
+            Log(LogLevel.Error, "SendNotification: Exception: {0}", ex)
             Return False
         End Try
     End Function
@@ -53,7 +53,7 @@ Public Class EmailSender
                     End Try
                 End Using
             Catch ex As Exception
-                LogWriter.Log(LogLevel.Error, "SendMail: Exception: {0}", ex)
+                Log(LogLevel.Error, "SendMail: Exception: {0}", ex)
             End Try
         End If
     End Sub

@@ -131,10 +131,10 @@ Namespace CabineTRACK_Host_App
                         ' A reply whose payload is Nothing still counts as received; the caller
                         ' just gets Nothing.
                         If (RPYPayload Is Nothing) Then
-                            Logger.Log(LogLevel.Debug, "RPY is packet, but could not decode payload.", {})
+                            Log(LogLevel.Debug, "RPY is packet, but could not decode payload.", {})
                         End If
                     Else
-                        Logger.Log(LogLevel.Error, "Failed to send MSG, RPY not received.", {})
+                        Log(LogLevel.Error, "Failed to send MSG, RPY not received.", {})
                     End If
                 End If
             End If

@@ -67,7 +67,7 @@ Namespace CabineTRACK_Host_App
 
             ' The connection object is kept, so Shutdown can run again without throwing and
             ' IsConnected asks the connection itself.
-            mXmlComm.Close()
+            mXmlComm.Stop()
         End Sub
 
         Protected Sub mXmlComm_SocketClosed(ByVal XmlConn As XmlConnection)
@@ -90,5 +90,11 @@ Namespace CabineTRACK_Host_App
 
 #End Region
 
+    End Class
+
+    ''' <summary>Packet types of the XML socket protocol.</summary>
+    Public NotInheritable Class XmlPacket
+        ''' <summary>The packet type that carries a station message.</summary>
+        Public Const PayloadTypeMSG As String = "DATA"
     End Class
 End Namespace

@@ -1,9 +1,9 @@
 Imports System.Threading
 Imports System.Xml
-Imports NorthernApex
-Imports NorthernApex.CabineTRACK.Primewood
-Imports NorthernApex.Threading
-Imports NorthernApex.Utility
+Imports RenleTro
+Imports RenleTro.CabineTRACK.Lordezo
+Imports RenleTro.Threading
+Imports RenleTro.Utility
 
 Namespace CabineTRACK_Host_App
 Public Class StationControl
@@ -75,13 +75,13 @@ Public Class StationControl
 			' connection cannot mark the station offline after the swap.
 			RemoveHandler mStnComm.ConnectionClosed, AddressOf mStnComm_ConnectionClosed
 			RemoveHandler mStnComm.DataReceived, AddressOf mStnComm_DataReceived
-			mStnComm.CloseConnection()
+			mStnComm.Shutdown()
 		End If
 
 		mStnComm = StnComm
 		AddHandler mStnComm.ConnectionClosed, AddressOf mStnComm_ConnectionClosed
 		AddHandler mStnComm.DataReceived, AddressOf mStnComm_DataReceived
-		mStnComm.CreateConnection()
+		mStnComm.Start()
 	End Sub
 
 	Public Sub UpdateStationConfig(StnConfig As StationConfig)
@@ -95,7 +95,7 @@ Public Class StationControl
 		Dim xHandles As WaitHandle() = {ShutdownHandle, mRxDataQueue.WaitHandle}
 
 		bExit = False
-		mStnComm.CreateConnection()
+		mStnComm.Start()
 
 		Do
 			Try
@@ -117,7 +117,7 @@ Public Class StationControl
 			End Try
 		Loop Until bExit
 
-		mStnComm.CloseConnection()
+		mStnComm.Shutdown()
 	End Sub
 
 	Protected Sub mStnComm_ConnectionClosed(sender As StationComm)
@@ -200,7 +200,7 @@ Public Class StationControl
 		' mStnStatus is never reassigned after construction, so the object returned by Status
 		' always receives the update.
 		mStnStatus.Copy(NewStnStatus)
-		If (StnStatusEvent.HasChanges) Then
+		If (StnStatusEvent.AnyStateChanges()) Then
 			OnStationStatusChanged(StnStatusEvent)
 		End If
 	End Sub

@@ -37,6 +37,15 @@ Public Class StationInfo
     End Property
 
 
+    ''' <summary>
+    ''' The enabled state that the station last reported; False before it reported any.
+    ''' </summary>
+    Public ReadOnly Property IsEnabled As Boolean
+        Get
+            Return StnStatus IsNot Nothing AndAlso StnStatus.IsEnabled
+        End Get
+    End Property
+
     Public ReadOnly Property IsOnLine As Boolean
         Get
             ' The result is not StnStatus.IsOnLine itself: it picks one of two embedded-resource

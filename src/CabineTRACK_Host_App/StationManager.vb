@@ -2,14 +2,14 @@ Imports System.Threading
 Imports System.Net
 Imports System.Net.Sockets
 
-Imports NorthernApex.Data
-Imports NorthernApex.NAAP
-Imports NorthernApex.Logger
-Imports NorthernApex.Threading
-Imports NorthernApex.Utility
-Imports NorthernApex.CabineTRACK
-Imports NorthernApex.CabineTRACK.AWC
-Imports NorthernApex.CabineTRACK.Primewood
+Imports RenleTro.Data
+Imports RenleTro.NAAP
+Imports RenleTro.Logger
+Imports RenleTro.Threading
+Imports RenleTro.Utility
+Imports RenleTro.CabineTRACK
+Imports RenleTro.CabineTRACK.CALVENEX
+Imports RenleTro.CabineTRACK.Lordezo
 
 
 Namespace CabineTRACK_Host_App
@@ -96,6 +96,7 @@ Public Class StationManager
     Protected Overrides Sub ThreadMain()
 
         Utility.SetThreadName(Me)
+        InitManager()
 
         ' The wait set covers queued data, a reload request and shutdown, so the loop sleeps until
         ' one of them is signalled.
@@ -121,13 +122,14 @@ Public Class StationManager
             End If
         End While
 
+        ShutdownManager()
         Utility.ClearThreadName(Me)
 
     End Sub
 
     Protected Sub InitManager()
 
-        mDBMgr = New DBManager
+        mDBMgr = DBManager.GetInstance()
 
         Log(LogLevel.Debug, "StationManager.InitializeComm()")
         mDataQueue = New BlockingQueue(Of Object)(512)
@@ -138,13 +140,13 @@ Public Class StationManager
         ' connection can already be matched by address.
         InitializeAllStations()
 
-        mNAAPListener = New Listener(System.Net.IPAddress.Any, CInt(glbConfigMgr.ListenerPort))
+        mNAAPListener = New Listener(System.Net.IPAddress.Any, CInt(App.Configuration.ListenPort))
         mNAAPListener.Listen()
         mNAAPListener.BeginAcceptSession(New AsyncCallback(AddressOf mNAAPListener_AsyncCallback), mNAAPListener)
 
         ' Raw sockets use the next port after the session listener; with ListenerPort 5000 they
         ' arrive on 5001.
-        mTcpListener = New TcpListener(System.Net.IPAddress.Any, CInt(glbConfigMgr.ListenerPort) + 1)
+        mTcpListener = New TcpListener(System.Net.IPAddress.Any, CInt(App.Configuration.ListenPort) + 1)
         mTcpListener.Start()
         mTcpListener.BeginAcceptSocket(New AsyncCallback(AddressOf mTcpListener_AsyncCallback), mTcpListener)
 
@@ -184,7 +186,7 @@ Public Class StationManager
                         ' Any failure in this step is logged, and a new accept is still started
                         ' below, so one bad connection does not stop the listener.
                         Dim Session As Socket = Listener.EndAcceptSocket(ar)
-                        NewStationControl(New StationComm(Session))
+                        NewStationControl(New StationCommXml(Session))
                     Catch Ex As Exception
                         Log(LogLevel.Warning, "StationManager.mTcpListener_AsyncCallback: Exception during negotiation '{0}'.", Ex)
                     End Try
@@ -217,7 +219,7 @@ Public Class StationManager
                     Try
                         Dim Session As Session
                         Session = Listener.EndAcceptSession(ar)
-                        NewStationControl(New StationComm(Session))
+                        NewStationControl(New StationCommNAAPv2(Session))
                     Catch Ex As Exception
                         Log(LogLevel.Warning, "StationManager.mNAAPListener_AsyncCallback: Exception during negotiation '{0}'.", Ex)
                     End Try
@@ -244,7 +246,7 @@ Public Class StationManager
         Try
 
             ' The comm object's Name is used as the station's IP address for the lookup.
-            Dim Name As String = StnComm.Name
+            Dim Name As String = StnComm.RemoteIPAddress
             Dim StnInfo As StationInfo = LookupStationByIPAddress(Name)
 
             'Find the matching station
@@ -254,17 +256,17 @@ Public Class StationManager
                 ' A station that reconnects keeps its existing controller, which is handed the new
                 ' comm object; only the first connection creates and starts a controller.
                 If StnInfo.StnCtrl IsNot Nothing Then
-                    StnInfo.StnCtrl.NewCommObject(StnComm)
+                    StnInfo.StnCtrl.SetStationComm(StnComm)
                 Else
 
-                    StnInfo.StnCtrl = New StationCtrl(StnComm, StnInfo.StnConfig, mDataQueue)
+                    StnInfo.StnCtrl = New StationControl(StnComm, StnInfo.StnConfig, mDataQueue)
                     StnInfo.StnCtrl.Start()
 
                 End If
 
             Else
                 'Close the connection if it does not match a station registered in the database
-                StnComm.Close()
+                StnComm.Shutdown()
             End If
         Catch Ex As Exception
             'Catch and log anything that goes wrong
@@ -279,7 +281,7 @@ Public Class StationManager
         'Try initializing all stations
         Try
 
-            Dim Lst As List(Of StationConfig) = mDBMgr.LoadStationConfigList()
+            Dim Lst As List(Of StationConfig) = mDBMgr.GetStationList()
             ' The list is rebuilt from scratch and StationAdded is raised per station; if loading
             ' throws, the list keeps the stations added before the failure.
             mStnInfoList = New List(Of StationInfo)
@@ -310,7 +312,7 @@ Public Class StationManager
             ' until the list is consistent again. Event handlers also run while the lock is held.
             SyncLock mStnInfoList
 
-                Dim Lst As List(Of StationConfig) = mDBMgr.LoadStationConfigList()
+                Dim Lst As List(Of StationConfig) = mDBMgr.GetStationList()
                 Dim ExtraStnLst As List(Of StationInfo) = New List(Of StationInfo)
 
                 ' Stations are matched to database rows by IP address only; a changed address
@@ -330,7 +332,7 @@ Public Class StationManager
                                 StnInfo.StnConfig.StationAlias = StnCfg.StationAlias
 
                                 If StnInfo.StnCtrl IsNot Nothing Then
-                                    StnInfo.StnCtrl.StationConfig = StnInfo.StnConfig
+                                    StnInfo.StnCtrl.UpdateStationConfig(StnInfo.StnConfig)
                                 End If
 
                                 RaiseEvent StationModified(StnInfo)
@@ -394,6 +396,10 @@ Public Class StationManager
 
     End Sub
 
+    Protected Function CreateStationInfo(ByVal StnCfg As StationConfig) As StationInfo
+        Return New StationInfo(StnCfg)
+    End Function
+
     Protected Sub CloseAllStations()
         'Try closing all stations
         Try
@@ -406,7 +412,7 @@ Public Class StationManager
                         Log(LogLevel.Info, "StationManager.CloseAllStations(): Disconnecting station '{0}'.", StnInfo.StnCtrl.Name)
                         ' Disconnect only; the controllers stay attached to their StationInfo
                         ' until the list is cleared.
-                        StnInfo.StnCtrl.Disconnect()
+                        StnInfo.StnCtrl.Stop()
                     End If
                 Next
 
@@ -479,8 +485,8 @@ Public Class StationManager
             ' Select Case True takes the first TypeOf that matches, so the order of the cases
             ' decides which handler gets a packet.
             Select Case True
-                Case TypeOf DataPkt Is Primewood.TagObservation
-                    OnTagObservation(CType(DataPkt, Primewood.TagObservation))
+                Case TypeOf DataPkt Is Lordezo.TagObservation
+                    OnTagObservation(CType(DataPkt, Lordezo.TagObservation))
 
                 Case TypeOf DataPkt Is StationStatusEvent
                     OnStationStatusEvent(CType(DataPkt, StationStatusEvent))
@@ -497,7 +503,7 @@ Public Class StationManager
 
     End Sub
 
-    Protected Sub OnTagObservation(ByVal TagObs As Primewood.TagObservation)
+    Protected Sub OnTagObservation(ByVal TagObs As Lordezo.TagObservation)
 
         If TagObs Is Nothing Then Exit Sub
 
@@ -505,6 +511,7 @@ Public Class StationManager
 
             'Log the tag observation
             LogTagObservation(TagObs)
+            DBManager2.GetInstance().InsertRFIDExportRecord(TryConvertTagObservationToRFIDExportRecord(TagObs))
 
         Catch Ex As Exception
             Log(LogLevel.Warning, "StationManager.OnTagObservation(): Exception '{0}'.", Ex)
@@ -566,7 +573,7 @@ Public Class StationManager
 
     End Sub
 
-    Protected Sub LogTagObservation(ByVal TagObs As Primewood.TagObservation)
+    Protected Sub LogTagObservation(ByVal TagObs As Lordezo.TagObservation)
 
         If TagObs Is Nothing Then Exit Sub
 
@@ -583,7 +590,7 @@ Public Class StationManager
             End If
 
             'Log the tag observation
-            mDBMgr.LogTagObservationData(TagObs)
+            mDBMgr.InsertTagObservation(TagObs)
 
         Catch Ex As Exception
             Log(LogLevel.Warning, "StationManager.LogTagObservation(): Exception '{0}'.", Ex)
@@ -592,13 +599,13 @@ Public Class StationManager
 
     End Sub
 
-    Protected Function TryConvertTagObservationToRFIDExportRecord(ByVal TagObs As Primewood.TagObservation) As RFIDExportRecord
+    Protected Function TryConvertTagObservationToRFIDExportRecord(ByVal TagObs As Lordezo.TagObservation) As RFIDExportRecord
 
         If TagObs Is Nothing Then Return Nothing
 
         Try
-            Dim AWC96 As AWC96 = TryCast(TagObs.TagData, AWC96)
-            Dim ExportRecord As RFIDExportRecord = New RFIDExportRecord(TagObs.Timestamp, AWC96)
+            Dim CALVENEX96 As CALVENEX96 = TryCast(TagObs.TagData, CALVENEX96)
+            Dim ExportRecord As RFIDExportRecord = New RFIDExportRecord(TagObs.Timestamp, CALVENEX96)
 
             ExportRecord.ReadLocation = ComposeReadLocation(TagObs)
             ExportRecord.RecordType = TagObs.ObsTypeAsChar
@@ -620,7 +627,7 @@ Public Class StationManager
 
     End Function
 
-    Private Function ComposeReadLocation(ByVal TagObs As Primewood.TagObservation) As String
+    Private Function ComposeReadLocation(ByVal TagObs As Lordezo.TagObservation) As String
 
         'Convert the station name, Reader ID and Antenna into the reader location
         Return (TagObs.StationName & "   ").Substring(0, 3) & (TagObs.ReaderId Mod 10).ToString & (TagObs.Antenna Mod 10).ToString
@@ -628,19 +635,19 @@ Public Class StationManager
     End Function
 
     <Obsolete("Redundant Function: TagObservation.ObsTypeAsChar()")> _
-    Protected Function ConvertObsTypeToRecordType(ByVal ObsType As Primewood.TagObservation.ObservationType) As String
+    Protected Function ConvertObsTypeToRecordType(ByVal ObsType As Lordezo.TagObservation.ObservationType) As String
 
         Select Case ObsType
-            Case Primewood.TagObservation.ObservationType.Processed : Return "C"
-            Case Primewood.TagObservation.ObservationType.Read : Return "V"
-            Case Primewood.TagObservation.ObservationType.Scrapped : Return "S"
-            Case Primewood.TagObservation.ObservationType.UnProcessed : Return "U"
-            Case Primewood.TagObservation.ObservationType.Rejected : Return "R"
-            Case Primewood.TagObservation.ObservationType.VOID : Return "X"
-            Case Primewood.TagObservation.ObservationType.Notated : Return "N"
-            Case Primewood.TagObservation.ObservationType.Audited : Return "A"
+            Case Lordezo.TagObservation.ObservationType.Processed : Return "C"
+            Case Lordezo.TagObservation.ObservationType.Read : Return "V"
+            Case Lordezo.TagObservation.ObservationType.Scrapped : Return "S"
+            Case Lordezo.TagObservation.ObservationType.UnProcessed : Return "U"
+            Case Lordezo.TagObservation.ObservationType.Rejected : Return "R"
+            Case Lordezo.TagObservation.ObservationType.VOID : Return "X"
+            Case Lordezo.TagObservation.ObservationType.Notated : Return "N"
+            Case Lordezo.TagObservation.ObservationType.Audited : Return "A"
             ' Unknown maps to an empty record type, while any value not listed falls back to "C".
-            Case Primewood.TagObservation.ObservationType.Unknown : Return ""
+            Case Lordezo.TagObservation.ObservationType.Unknown : Return ""
             Case Else : Return "C"
         End Select
 
@@ -735,7 +742,7 @@ Public Class StationManager
 
     Protected Sub SendStatusChangedEmail(ByVal StnStatusEvent As StationStatusEvent)
 
-        If glbConfigMgr.EnableAlerts Then
+        If App.Configuration.Email_Enabled Then
             Dim Str As New Text.StringBuilder
             Dim Str1 As Text.StringBuilder
 
@@ -753,7 +760,7 @@ Public Class StationManager
             Str1 = Str.AppendLine(CStr(IIf(StnStatusEvent.ReaderOnLineChanged, "*", " ")) & "Reader connection: " & CStr(IIf(StnStatusEvent.NewStatus.ReaderIsOnLine, "On line", "Off line")))
             Str1 = Str.AppendLine()
             Str1 = Str.AppendLine(Date.Now.ToString)
-            Dim DR As Boolean = AddEmailJob(Str.ToString)
+            Dim DR As Boolean = EmailSender.SendNotification(Str.ToString)
 
         End If
 

@@ -1,4 +1,4 @@
-Imports NorthernApex
+Imports RenleTro
 
 Namespace CabineTRACK_Host_App
 
@@ -136,7 +136,7 @@ Namespace CabineTRACK_Host_App
     End Class
 
     Public Class SystemManager
-        Inherits NorthernApex.Threading.ThreadManager
+        Inherits RenleTro.Threading.ThreadManager
 
         ''' <summary>
         ''' The single instance is built when the type is first used, and the Protected constructor
@@ -152,7 +152,7 @@ Namespace CabineTRACK_Host_App
 
         Public Sub UpdateStationList()
 
-            mStnMgr.Update()
+            mStnMgr.UpdateStationList()
 
         End Sub
 #Region "Event Handlers of STATION MANAGER EVENTS"
@@ -173,6 +173,7 @@ Namespace CabineTRACK_Host_App
         Protected Overloads Overrides Sub ThreadMain()
 
             Logger.Add("Main thread started.")
+            InitManager()
 
             Dim WaitEvents(0 To 0) As System.Threading.WaitHandle
 
@@ -180,13 +181,14 @@ Namespace CabineTRACK_Host_App
 
             With mStnMgr
                 ' Waits with no timeout, with ExitEvent in the wait set, and ends once
-                ' WaitForEvents returns False.
-                While .WaitForEvents(WaitEvents, Threading.Timeout.Infinite, False)
+                ' ExitEvent is set.
+                While System.Threading.WaitHandle.WaitAny(WaitEvents, System.Threading.Timeout.Infinite, False) <> 0
 
                 End While
             End With
 
 
+            ShutdownManager()
             Logger.Add("Main thread stopped.")
 
         End Sub
@@ -200,10 +202,10 @@ Namespace CabineTRACK_Host_App
         ''' having been called first.
         ''' </summary>
         Protected Sub InitManager()
-            Logger.Add(NorthernApex.Logger.LogLevel.Warning, "Host Application System Manager initialization started...")
+            Logger.Add(RenleTro.Logger.LogLevel.Warning, "Host Application System Manager initialization started...")
 
 
-            mStnMgr = NorthernApex.StationManager.GetInstance()
+            mStnMgr = StationManager.GetInstance()
 
             '' Reroute these events from the StationManager directly out the SystemManager so the calling program
             '' can handle the events directly with less code.
@@ -214,15 +216,15 @@ Namespace CabineTRACK_Host_App
             AddHandler mStnMgr.StationStatusChanged, AddressOf mStnMgr_StationStatusChanged
             ' Runs after the handlers are attached so that events raised by the first update are
             ' forwarded.
-            mStnMgr.Update()
+            mStnMgr.Start()
 
         End Sub
 
         Protected Sub ShutdownManager()
 
-            Logger.Add(NorthernApex.Logger.LogLevel.Warning, "Host Application System Manager shut down started...")
+            Logger.Add(RenleTro.Logger.LogLevel.Warning, "Host Application System Manager shut down started...")
 
-            mStnMgr.ExitForm()
+            mStnMgr.Stop()
             Dim Result = mStnMgr.WaitForExit(DO_NOT_WAIT)
 
         End Sub

@@ -62,7 +62,7 @@ Public Class frmEditStation
     ''' <summary>
     ''' OK follows only the most recent control's validation result.
     ''' </summary>
-    Private Sub UpdateOKEnabled(ByVal c As Windows.Forms.Control, ByVal Valid As Boolean)
+    Private Sub UpdateOKEnabled(ByVal c As Control, ByVal Valid As Boolean)
         Me.OkButton.Enabled = Valid
     End Sub
 

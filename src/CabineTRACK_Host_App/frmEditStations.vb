@@ -203,10 +203,10 @@ Public Class frmEditStations
         Dim objStation, objCurStation As StationConfig
 
         ' Get the full list of Stations from the database
-        alstStations = db.Stations
+        alstStations = db.GetStationList()
 
         ' add the stations of the saved order to the grid first
-        strSelList = frmMain.theSession.SelectedStations
+        strSelList = My.Settings.StationViewOrder
         ' The saved order is a tab-separated list of station names, the same form
         ' DetectStationOrderChange writes. RemoveEmptyEntries drops empty names, so "A" & vbTab &
         ' vbTab & "B" gives A, B. Names with no matching station are skipped.
@@ -316,10 +316,10 @@ Public Class frmEditStations
 
         blnReturn = False
         ' get the station config editor UI created
-        frmEditor = New frmEditStation(objStationCfg, db.Stations)
+        frmEditor = New frmEditStation(objStationCfg, db.GetStationList())
         Try
             If frmEditor.ShowDialog = DialogResult.OK Then
-                objStationCfg = frmEditor.StationConfig
+                objStationCfg = frmEditor.StnConfig
 
                 ' save it into the database
                 If db.UpdateStation(objStationCfg) Then
@@ -369,11 +369,11 @@ Public Class frmEditStations
         blnReturn = False
 
         ' get the station config editor UI created
-        frmEditor = New frmEditStation(Nothing, db.Stations)
+        frmEditor = New frmEditStation(Nothing, db.GetStationList())
         Try
             frmEditor.Owner = Nothing
             If frmEditor.ShowDialog = DialogResult.OK Then
-                objStationCfg = frmEditor.StationConfig
+                objStationCfg = frmEditor.StnConfig
                 intStationCount = LvwStations.Items.Count
 
                 ' save it into the database
@@ -555,8 +555,9 @@ Public Class frmEditStations
         ' The session is written only when the joined string differs from what was loaded. A saved
         ' list with empty entries or names of deleted stations counts as a change and is
         ' rewritten.
-        If strOrder <> frmMain.theSession.SelectedStations Then
-            frmMain.theSession.SelectedStations = strOrder
+        If strOrder <> My.Settings.StationViewOrder Then
+            My.Settings.StationViewOrder = strOrder
+            My.Settings.Save()
             _blnStnViewOrderChanged = True
         End If
         Return blnReturn
@@ -565,7 +566,7 @@ Public Class frmEditStations
     Private Function GetStationByName(ByVal astrName As String) As StationConfig
         Dim lstStatCfg As List(Of StationConfig)
         Dim objStatCfg As StationConfig
-        lstStatCfg = db.Stations
+        lstStatCfg = db.GetStationList()
         For Each objStatCfg In lstStatCfg
             If objStatCfg.Name = astrName Then
                 Return objStatCfg

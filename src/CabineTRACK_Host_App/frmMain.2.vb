@@ -39,8 +39,26 @@ Partial Public Class frmMain
         e.Cancel = Not closing
     End Sub
 
+    ''' <summary>
+    ''' Restores the window and its check boxes as they were saved, puts the tray manager on the
+    ''' window and starts the services.
+    ''' </summary>
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
+        RestoreWindowState()
+        KeepWindowOnTop = My.Settings.KeepWindowOnTop
+        _minToSysTrayManager = New MinToSysTrayMgr(Me, My.Settings.MinimizeToSysTray)
+        _minToSysTrayManager.MinimizeOnClose = My.Settings.Prompt_Close_To_SysTray
+        _minToSysTrayManager.Enabled = My.Settings.MinimizeToSysTray
+        MinimizeToSysTray = My.Settings.MinimizeToSysTray
+        InitializeServices()
+    End Sub
+
     Protected Overrides Sub OnFormClosed(ByVal e As System.Windows.Forms.FormClosedEventArgs)
         MyBase.OnFormClosed(e)
+        My.Settings.KeepWindowOnTop = KeepWindowOnTop
+        My.Settings.MinimizeToSysTray = MinimizeToSysTray
+        SaveWindowState()
         ' Threads are stopped before ShutdownServices disposes the database.
         stopThreads()
         ShutdownServices()
@@ -71,7 +89,7 @@ Partial Public Class frmMain
                 _minimizeToTrayEnabled = value
                 ' Before the tray manager exists, only the flag is stored.
                 If _minToSysTrayManager IsNot Nothing Then
-                    _minToSysTrayManager.MinToSysTray = _minimizeToTrayEnabled
+                    _minToSysTrayManager.Enabled = _minimizeToTrayEnabled
                 End If
                 AutoScrollCheckBox.Checked = MinimizeToSysTray
             End If
@@ -87,11 +105,11 @@ Partial Public Class frmMain
         frm = New frmEditStations
         Try
             Dim result = frm.ShowDialog
-            If frm.StationsChanged Then
+            If frm.StnViewOrderChanged Then
                 ReloadStationList()
             End If
-            If frm.NewInputAdded Then
-                DBManager.LoadStations(_stationWatcher)
+            If frm.StnConfigChanged Then
+                _stationWatcher?.UpdateStationList()
             End If
         Finally
             If frm IsNot Nothing Then
@@ -213,26 +231,73 @@ Partial Public Class frmMain
         ' connect runs on this thread.
         Application.DoEvents()
 
-        _database = DBManager.Connect()
+        _database = DBManager.GetInstance()
+        _database.Connect(My.Settings.CabineTRACKSqlConnectionString)
+        DBManager2.GetInstance().ConnectionString = My.Settings.RFIDExportSqlConnectionString
         _database.RegisterHost(My.Computer.Name, 0)
-        Logger.AddListener(New DBLogListener(LogLevel.Error, New TextLogListener(LogLevel.Info)))
+        Logger.AddListener(New DBEventLogger(LogLevel.Error, New TextLogListener(LogLevel.Info)))
         UpdateStatusLabel(StatusLabel, "", _database.TestConnection)
 
         ' Without a working connection no watcher is created, and the station list receives no
         ' events.
         If _database.TestConnection Then
-            _stationWatcher = New SystemManager()
+            _stationWatcher = SystemManager.GetInstance()
             ' Handlers are attached before Start, so events raised as soon as the watcher starts
             ' are not missed.
             AddHandler _stationWatcher.StationAdded, New StationManager.StationUpdateDelegate(AddressOf OnStationAdded)
-            AddHandler _stationWatcher.StationChanged, New StationManager.StationUpdateDelegate(AddressOf OnStationChanged)
+            AddHandler _stationWatcher.StationModified, New StationManager.StationUpdateDelegate(AddressOf OnStationChanged)
             AddHandler _stationWatcher.StationRemoved, New StationManager.StationUpdateDelegate(AddressOf OnStationRemoved)
             AddHandler _stationWatcher.StationConnectionStatusChanged, New StationManager.StationConnectionStatusChangedDelegate(AddressOf OnStationConnectionChanged)
             AddHandler _stationWatcher.StationStatusChanged, New StationManager.StationStatusChangedDelegate(AddressOf OnStationStatusChanged)
 
             _stationWatcher.Start()
         End If
+
+        If _snapshotManager Is Nothing Then
+            _snapshotManager = New DataSnapshotManager(My.Settings.SnapshotSrcSqlConnectionString, My.Settings.SnapshotDstSqlConnectionString,
+                                                       My.Settings.SnapshotTableNames.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(t) t.Trim()).ToList())
+            _snapshotManager.Start()
+        End If
     End Sub
+    ''' <summary>
+    ''' Stops the data snapshot thread.
+    ''' </summary>
+    Private Sub stopThreads()
+        If _snapshotManager IsNot Nothing Then
+            _snapshotManager.Stop()
+            _snapshotManager.WaitForExit(5000)
+            _snapshotManager = Nothing
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows how the window and its menus are used.
+    ''' </summary>
+    Private Sub ShowHelp()
+        MessageBox.Show(String.Join(Environment.NewLine, {
+            My.Application.Info.ProductName & " " & My.Application.Info.Version.ToString(),
+            "",
+            "The list shows each configured station: its name, description and IP address, whether it is enabled,",
+            "available and running, and whether its reader is on line. Stations connect to this host by themselves.",
+            "",
+            "Tools > Edit Stations: add, edit, delete and order the stations.",
+            "Tools > Options: the database connection and e-mail notification settings.",
+            "Tools > Refresh: checks the database connection and reloads the station list.",
+            "Keep window on top / Minimize to system tray: window behaviour, kept between runs.",
+            "",
+            "The status bar turns red while the database cannot be reached."}),
+            My.Application.Info.ProductName & " Help", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the database state again and has the station service reload its list.
+    ''' </summary>
+    Private Sub LoadOutput()
+        UpdateStatusLabel(StatusLabel, "", _database IsNot Nothing AndAlso _database.TestConnection)
+        If _stationWatcher IsNot Nothing Then _stationWatcher.UpdateStationList()
+        ReloadStationList()
+    End Sub
+
     ''' <summary>
     ''' Closes all System Resources
     ''' </summary>

@@ -203,7 +203,7 @@ Partial Public Class frmMain
 
         Me.SuspendLayout()
 
-        Dim cData As String = My.Settings.StationOrder
+        Dim cData As String = My.Settings.StationViewOrder
 
         Dim iItem As Integer
         Dim aCriteria As List(Of String)
@@ -211,9 +211,10 @@ Partial Public Class frmMain
         Dim lstItem As ListViewItem
         Dim cAlias As String
 
-        ' StationOrder holds one station name per line, split on line feeds, with blank lines
-        ' dropped. For example, "B" then "A" puts B in slot 0 and A in slot 1.
-        aCriteria = cData.Split(New Char() {Chr(10)}, StringSplitOptions.RemoveEmptyEntries).ToList()
+        ' StationViewOrder holds the station names tab-separated, as the Edit Stations dialog
+        ' writes them, with empty entries dropped. For example, "B", tab, "A" puts B in slot 0
+        ' and A in slot 1.
+        aCriteria = cData.Split(New Char() {ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries).ToList()
         iItem = 0
 
         For iIndex = 0 To aCriteria.Count - 1
@@ -235,6 +236,13 @@ Partial Public Class frmMain
 
         Me.ResumeLayout()
     End Sub
+
+    ''' <summary>
+    ''' The status shown for a station that has reported none: every flag off.
+    ''' </summary>
+    Private Function GetUnknownAppStatus() As StationStatus
+        Return New StationStatus()
+    End Function
 
     Private Function FindItemIndex( _
                     ByVal cAlias As String) As Integer

@@ -41,15 +41,12 @@ Partial Class frmMain
     Protected Sub SaveWindowState()
         ' RestoreBounds holds the normal-state rectangle, while Bounds holds the current one.
         If CInt(Me.WindowState) = App.EmbeddedResourceReader.ReadInt32(3904) Then
-            My.Settings.MainWindowBounds = Me.RestoreBounds
+            My.Settings.Bounds = Me.RestoreBounds
         Else
-            My.Settings.MainWindowBounds = Me.Bounds
+            My.Settings.Bounds = Me.Bounds
         End If
 
-        My.Settings.MainWindowState = Me.WindowState
-
-        My.Settings.MainSplitterDistance = Me.MainSplitterDistance
-        My.Settings.DetailSplitterDistance = Me.DetailSplitterDistance
+        My.Settings.WindowState = Me.WindowState
 
         My.Settings.Save()
     End Sub
@@ -57,12 +54,9 @@ Partial Class frmMain
     ''' <summary>Sets the form's location and/or size according to the user's previous preferences.</summary>
     Protected Sub RestoreWindowState()
         ' Empty bounds are skipped, so the designer's size and location stay.
-        If Not My.Settings.MainWindowBounds.IsEmpty Then Me.Bounds = My.Settings.MainWindowBounds
+        If Not My.Settings.Bounds.IsEmpty Then Me.Bounds = My.Settings.Bounds
 
-        Me.WindowState = My.Settings.MainWindowState
-
-        Me.MainSplitterDistance = My.Settings.MainSplitterDistance
-        Me.DetailSplitterDistance = My.Settings.DetailSplitterDistance
+        Me.WindowState = My.Settings.WindowState
     End Sub
 
     ''' <summary>

@@ -93,6 +93,8 @@ Partial Public Class frmMain
   Private _stationConfigs As List(Of StationConfig)
 
   Private _stationWatcher As SystemManager
+
+  Private _snapshotManager As DataSnapshotManager
 #End Region
 
 #Region " Events "
@@ -109,6 +111,98 @@ Partial Public Class frmMain
 
   End Sub
 #End Region
+
+  'The layout: menu, station list, the two check boxes and the status bar.
+  <System.Diagnostics.DebuggerStepThrough()> _
+  Private Sub InitializeComponent()
+    Me._components = New System.ComponentModel.Container()
+    Me.MenuBar = New System.Windows.Forms.MenuStrip()
+    Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem("&File")
+    Me.mnuFileExit = New System.Windows.Forms.ToolStripMenuItem("E&xit")
+    Me.mnuTools = New System.Windows.Forms.ToolStripMenuItem("&Tools")
+    Me.mnuToolsEditStations = New System.Windows.Forms.ToolStripMenuItem("&Edit Stations...")
+    Me.mnuToolsOptions = New System.Windows.Forms.ToolStripMenuItem("&Options...")
+    Me.RefreshMenuItem = New System.Windows.Forms.ToolStripMenuItem("&Refresh")
+    Me.mnuHelp = New System.Windows.Forms.ToolStripMenuItem("&Help")
+    Me.mnuHelpContents = New System.Windows.Forms.ToolStripMenuItem("&Contents")
+    Me.StationList = New System.Windows.Forms.ListView()
+    Me.colStationName = New System.Windows.Forms.ColumnHeader() With {.Text = "Station", .Width = 120}
+    Me.colStationDescription = New System.Windows.Forms.ColumnHeader() With {.Text = "Description", .Width = 180}
+    Me.colStationIPAddress = New System.Windows.Forms.ColumnHeader() With {.Text = "IP Address", .Width = 100}
+    Me.colStationState = New System.Windows.Forms.ColumnHeader() With {.Text = "Enabled", .Width = 90}
+    Me.colStationIPStatus = New System.Windows.Forms.ColumnHeader() With {.Text = "Available", .Width = 90}
+    Me.colStationStatus = New System.Windows.Forms.ColumnHeader() With {.Text = "Running", .Width = 90}
+    Me.colStationReaderStatus = New System.Windows.Forms.ColumnHeader() With {.Text = "Reader", .Width = 120}
+    Me.ContentPanel = New System.Windows.Forms.Panel()
+    Me.EnableCheckBox = New System.Windows.Forms.CheckBox()
+    Me.AutoScrollCheckBox = New System.Windows.Forms.CheckBox()
+    Me.StatusBar = New System.Windows.Forms.StatusStrip()
+    Me.StatusLabel = New System.Windows.Forms.ToolStripStatusLabel()
+    Me.MenuBar.SuspendLayout()
+    Me.ContentPanel.SuspendLayout()
+    Me.StatusBar.SuspendLayout()
+    Me.SuspendLayout()
+
+    Me.mnuFile.DropDownItems.Add(Me.mnuFileExit)
+    Me.mnuTools.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuToolsEditStations, Me.mnuToolsOptions, Me.RefreshMenuItem})
+    Me.mnuHelp.DropDownItems.Add(Me.mnuHelpContents)
+    Me.MenuBar.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuTools, Me.mnuHelp})
+    Me.MenuBar.Name = "MenuBar"
+    AddHandler Me.mnuFileExit.Click, Sub(sender, e) Me.Close()
+    AddHandler Me.mnuToolsEditStations.Click, AddressOf Me.HandleEditStationsClick
+    AddHandler Me.mnuToolsOptions.Click, AddressOf Me.HandleOptionsClick
+    AddHandler Me.RefreshMenuItem.Click, AddressOf Me.HandleRefreshClick
+    AddHandler Me.mnuHelpContents.Click, AddressOf Me.HandleHelpClick
+
+    Me.StationList.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colStationName, Me.colStationDescription, Me.colStationIPAddress, Me.colStationState, Me.colStationIPStatus, Me.colStationStatus, Me.colStationReaderStatus})
+    Me.StationList.Dock = System.Windows.Forms.DockStyle.Fill
+    Me.StationList.FullRowSelect = True
+    Me.StationList.HideSelection = False
+    Me.StationList.ShowItemToolTips = True
+    Me.StationList.View = System.Windows.Forms.View.Details
+    Me.StationList.Name = "StationList"
+
+    Me.EnableCheckBox.Text = "Keep window on top"
+    Me.EnableCheckBox.AutoSize = True
+    Me.EnableCheckBox.Location = New System.Drawing.Point(8, 6)
+    Me.EnableCheckBox.Name = "EnableCheckBox"
+    AddHandler Me.EnableCheckBox.CheckedChanged, AddressOf Me.HandleKeepOnTopChanged
+    Me.AutoScrollCheckBox.Text = "Minimize to system tray"
+    Me.AutoScrollCheckBox.AutoSize = True
+    Me.AutoScrollCheckBox.Location = New System.Drawing.Point(180, 6)
+    Me.AutoScrollCheckBox.Name = "AutoScrollCheckBox"
+    AddHandler Me.AutoScrollCheckBox.CheckedChanged, AddressOf Me.HandleMinimizeToTrayChanged
+    Me.ContentPanel.Controls.Add(Me.EnableCheckBox)
+    Me.ContentPanel.Controls.Add(Me.AutoScrollCheckBox)
+    Me.ContentPanel.Dock = System.Windows.Forms.DockStyle.Bottom
+    Me.ContentPanel.Height = 32
+    Me.ContentPanel.Name = "ContentPanel"
+
+    Me.StatusLabel.Spring = True
+    Me.StatusLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+    Me.StatusLabel.Name = "StatusLabel"
+    Me.StatusBar.Items.Add(Me.StatusLabel)
+    Me.StatusBar.Name = "StatusBar"
+
+    Me.ClientSize = New System.Drawing.Size(820, 400)
+    Me.Controls.Add(Me.StationList)
+    Me.Controls.Add(Me.ContentPanel)
+    Me.Controls.Add(Me.StatusBar)
+    Me.Controls.Add(Me.MenuBar)
+    Me.MainMenuStrip = Me.MenuBar
+    Me.Icon = CType(New System.ComponentModel.ComponentResourceManager(GetType(frmMain)).GetObject("$this.Icon"), System.Drawing.Icon)
+    Me.Name = "frmMain"
+    Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+    Me.Text = My.Application.Info.ProductName
+    Me.MenuBar.ResumeLayout(False)
+    Me.MenuBar.PerformLayout()
+    Me.ContentPanel.ResumeLayout(False)
+    Me.ContentPanel.PerformLayout()
+    Me.StatusBar.ResumeLayout(False)
+    Me.StatusBar.PerformLayout()
+    Me.ResumeLayout(False)
+    Me.PerformLayout()
+  End Sub
 
   'Form overrides dispose to clean up the component list.
   <System.Diagnostics.DebuggerNonUserCode()> _

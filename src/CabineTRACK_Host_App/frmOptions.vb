@@ -90,15 +90,15 @@ Public Class frmOptions
     ''' passes the Test button.
     ''' </summary>
     Private Sub InitializeControls()
-        Me.CabineTrackDbConnStrTextBox.Text = My.Settings.CabineTRACKDbConnStr.Trim()
+        Me.CabineTrackDbConnStrTextBox.Text = My.Settings.CabineTRACKSqlConnectionString.Trim()
         ' preserve the connection string prior to validation
         strConnStr = Me.CabineTrackDbConnStrTextBox.Text
 
-        Me.EnableEmailNotifications.Checked = My.Settings.EmailNotificaitons
-        Me.SmtpServerNameTextBox.Text = My.Settings.SMTPServerName.Trim()
-        Me.FromAddressTextBox.Text = My.Settings.EmailFromAddress.Trim()
-        Me.ToAddressTextBox.Text = My.Settings.EmailToAddress.Trim()
-        Me.SubjectTextBox.Text = My.Settings.EmailSubject.Trim()
+        Me.EnableEmailNotifications.Checked = My.Settings.Email_Enabled
+        Me.SmtpServerNameTextBox.Text = My.Settings.Email_SMTPServerName.Trim()
+        Me.FromAddressTextBox.Text = My.Settings.Email_FromAddress.Trim()
+        Me.ToAddressTextBox.Text = My.Settings.Email_ToAddress.Trim()
+        Me.SubjectTextBox.Text = My.Settings.Email_Subject.Trim()
 
         Call EnableEmailControls()
     End Sub
@@ -121,12 +121,12 @@ Public Class frmOptions
 
 
     Private Sub PopulateEmailSettingsOntoControls()
-        My.Settings.CabineTRACKDbConnStr = Me.CabineTrackDbConnStrTextBox.Text.Trim()
-        My.Settings.EmailNotificaitons = Me.EnableEmailNotifications.Checked
-        My.Settings.SMTPServerName = Me.SmtpServerNameTextBox.Text.Trim()
-        My.Settings.EmailFromAddress = Me.FromAddressTextBox.Text.Trim()
-        My.Settings.EmailToAddress = Me.ToAddressTextBox.Text.Trim()
-        My.Settings.EmailSubject = Me.SubjectTextBox.Text.Trim()
+        My.Settings.CabineTRACKSqlConnectionString = Me.CabineTrackDbConnStrTextBox.Text.Trim()
+        My.Settings.Email_Enabled = Me.EnableEmailNotifications.Checked
+        My.Settings.Email_SMTPServerName = Me.SmtpServerNameTextBox.Text.Trim()
+        My.Settings.Email_FromAddress = Me.FromAddressTextBox.Text.Trim()
+        My.Settings.Email_ToAddress = Me.ToAddressTextBox.Text.Trim()
+        My.Settings.Email_Subject = Me.SubjectTextBox.Text.Trim()
 
         My.Settings.Save()
     End Sub

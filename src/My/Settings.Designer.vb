@@ -281,6 +281,51 @@ Namespace My
                 Me("StationViewOrder") = value
             End Set
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("DBLog")>  _
+        Public ReadOnly Property DBLogPath() As String
+            Get
+                Return CType(Me("DBLogPath"),String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Prompt_Exit() As Boolean
+            Get
+                Return CType(Me("Prompt_Exit"),Boolean)
+            End Get
+            Set
+                Me("Prompt_Exit") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Prompt_WinExit() As Boolean
+            Get
+                Return CType(Me("Prompt_WinExit"),Boolean)
+            End Get
+            Set
+                Me("Prompt_WinExit") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Prompt_Close_To_SysTray() As Boolean
+            Get
+                Return CType(Me("Prompt_Close_To_SysTray"),Boolean)
+            End Get
+            Set
+                Me("Prompt_Close_To_SysTray") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
