@@ -38,11 +38,12 @@ Public Class StationInfo
 
 
     ''' <summary>
-    ''' The enabled state that the station last reported; False before it reported any.
+    ''' True while the station is connected, as its last status says: the connection events
+    ''' refresh this cell, and the status events the three cells after it.
     ''' </summary>
     Public ReadOnly Property IsEnabled As Boolean
         Get
-            Return StnStatus IsNot Nothing AndAlso StnStatus.IsEnabled
+            Return StnStatus IsNot Nothing AndAlso StnStatus.IsOnLine
         End Get
     End Property
 

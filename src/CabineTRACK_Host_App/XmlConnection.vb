@@ -261,7 +261,9 @@ Namespace CabineTRACK_Host_App
                                             Case Is < 0
                                                 log.Log(LogLevel.Warning, "Negative byte count received")
                                             Case 0
-                                                ' NOP
+                                                ' A successful receive of no bytes means the
+                                                ' station closed the connection.
+                                                mSocket.Close()
                                             Case Else
                                                 ' At most RX_BUFFER_SIZE (2048) bytes arrive per
                                                 ' call, which need not align with packet boundaries.

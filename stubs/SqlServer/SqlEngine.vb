@@ -166,7 +166,7 @@ Friend Class SqlEngine
     End Function
 
     ' ---- T-SQL to SQLite: splitting at ';' and a few rewrites outside string literals ----
-    Private Shared ReadOnly SetOption As New Regex("^\s*SET\s+(?!@)[A-Za-z_]+\b", RegexOptions.IgnoreCase)
+    Private Shared ReadOnly SetOption As New Regex("^(?:\s+|--[^\n]*\n?|/\*.*?\*/)*SET\s+(?!@)[A-Za-z_]+\b", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
     Private Shared ReadOnly FirstWord As New Regex("^(?:\s+|--[^\n]*\n?|/\*.*?\*/)*(\w+)", RegexOptions.Singleline)
     Private Shared ReadOnly OnlyComments As New Regex("^(?:\s+|--[^\n]*\n?|/\*.*?\*/)*$", RegexOptions.Singleline)
     Private Shared ReadOnly TriggerStart As New Regex("^\s*CREATE\s+(TEMP\w*\s+)?TRIGGER\b", RegexOptions.IgnoreCase)

@@ -227,7 +227,7 @@ Friend Class TdsSession
                         Else
                             Transaction(New TdsReader(msg), w)
                         End If
-                        Send(w)
+                        If Not AttentionWaiting() Then Send(w) ' cancelled meanwhile: only the DONE(ATTN) is sent
                     Case &H6 ' attention
                         Dim w As New TdsWriter() : w.Done(&HFD, &H20, 0, 0) : Send(w)
                     Case Else
@@ -269,6 +269,15 @@ Friend Class TdsSession
             ms.Write(body, 0, body.Length)
             If (hdr(1) And 1) <> 0 Then Return ms.ToArray()
         Loop
+    End Function
+
+    Private Function AttentionWaiting() As Boolean
+        Dim peek(0) As Byte
+        Try
+            Return _client.Available > 0 AndAlso _client.Client.Receive(peek, 0, 1, SocketFlags.Peek) = 1 AndAlso peek(0) = 6
+        Catch
+            Return False
+        End Try
     End Function
 
     Private Sub Send(w As TdsWriter, Optional type As Integer = 4)
@@ -393,7 +402,7 @@ Friend Class TdsSession
             If failure IsNot Nothing Then
                 w.ErrorToken(50000, 16, failure) : w.Done(&HFE, 2, &HE0, 0)
                 Exit Do
-            ElseIf Not String.Equals(proc.TrimStart("["c).Replace("sys.", "").TrimEnd("]"c), "sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+            ElseIf Not proc.Replace("[", "").Replace("]", "").Split("."c).Last().Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
                 w.ErrorToken(2812, 16, "Could not find stored procedure '" & proc & "'.")
                 w.Done(&HFE, If(moreRpcs, 3, 2), &HE0, 0)
             Else
