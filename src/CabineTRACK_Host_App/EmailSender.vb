@@ -75,8 +75,9 @@ Public Class EmailSender
 
         Protected Friend Function CreateSmtpClient() As SmtpClient
             Dim client As SmtpClient = New SmtpClient(Me.Host)
-            ' The server is contacted with the process account's default credentials.
-            client.UseDefaultCredentials = True
+            ' The server is contacted with the process account's default credentials (what
+            ' UseDefaultCredentials sets, which Mono's SmtpClient refuses).
+            client.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
             Return client
         End Function
 

@@ -247,7 +247,9 @@ Namespace CabineTRACK_Host_App
                             ' Start ping send timer
                             mTxPingTimer.Start()
 
-                            Do While mSocket.Connected = True
+                            ' A stop closes the socket from another thread, which Mono does not
+                            ' report through Connected, so the stop event ends the loop too.
+                            Do While mSocket.Connected = True AndAlso Not ShutdownEvent.WaitOne(0, False)
 
                                 ' Receive some data
                                 NumReceived = mSocket.Receive(mRxData, 0, mRxData.Length, SocketFlags.None, mRecvSocketError)
