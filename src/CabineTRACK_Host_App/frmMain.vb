@@ -179,6 +179,8 @@ Partial Public Class frmMain
     Me.ContentPanel.Name = "ContentPanel"
 
     Me.StatusLabel.Spring = True
+    Me.StatusLabel.AutoSize = False
+    Me.StatusLabel.Size = New System.Drawing.Size(200, 20)
     Me.StatusLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
     Me.StatusLabel.Name = "StatusLabel"
     Me.StatusBar.Items.Add(Me.StatusLabel)
