@@ -110,23 +110,18 @@ Namespace RenleTro.Data
         End Sub
 
         Public Function ExecuteReader(ByVal Sql As String) As SqlDataReader
-            SyncLock mLock
-                Try
-                    Using command As SqlCommand = CreateCommand(Sql)
-                        Return command.ExecuteReader()
-                    End Using
-                Catch ex As Exception
-                    OnCommandFailed(ex)
-                    Throw
-                End Try
-            End SyncLock
+            Return Execute(Sql, Function(command) command.ExecuteReader())
         End Function
 
         Public Function ExecuteNonQuery(ByVal Sql As String) As Integer
+            Return Execute(Sql, Function(command) command.ExecuteNonQuery())
+        End Function
+
+        Private Function Execute(Of T)(ByVal Sql As String, ByVal Run As Func(Of SqlCommand, T)) As T
             SyncLock mLock
                 Try
                     Using command As SqlCommand = CreateCommand(Sql)
-                        Return command.ExecuteNonQuery()
+                        Return Run(command)
                     End Using
                 Catch ex As Exception
                     OnCommandFailed(ex)
