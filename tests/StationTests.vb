@@ -150,7 +150,7 @@ Public Class StationTests
             ConnectionChanges.Enqueue(StnInfo.Name & " " & StnInfo.IsEnabled)
         End Sub
 
-        Private Shared Function FreePortPair() As Integer
+        Public Shared Function FreePortPair() As Integer
             For attempt As Integer = 1 To 20
                 Dim probe As New TcpListener(IPAddress.Any, 0)
                 probe.Start()

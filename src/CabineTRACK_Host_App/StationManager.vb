@@ -130,6 +130,8 @@ Public Class StationManager
     Protected Sub InitManager()
 
         mDBMgr = DBManager.GetInstance()
+        ' Cleared for a thread that starts again after a shutdown.
+        mShutdownInProgress = False
 
         Log(LogLevel.Debug, "StationManager.InitializeComm()")
         mDataQueue = New BlockingQueue(Of Object)(512)

@@ -205,15 +205,18 @@ Namespace CabineTRACK_Host_App
             Logger.Add(RenleTro.Logger.LogLevel.Warning, "Host Application System Manager initialization started...")
 
 
-            mStnMgr = StationManager.GetInstance()
+            ' The handlers are attached once, so a thread that starts again forwards each event once.
+            If mStnMgr Is Nothing Then
+                mStnMgr = StationManager.GetInstance()
 
-            '' Reroute these events from the StationManager directly out the SystemManager so the calling program
-            '' can handle the events directly with less code.
-            AddHandler mStnMgr.StationAdded, AddressOf mStnMgr_StationAdded
-            AddHandler mStnMgr.StationModified, AddressOf mStnMgr_StationModified
-            AddHandler mStnMgr.StationRemoved, AddressOf mStnMgr_StationRemoved
-            AddHandler mStnMgr.StationConnectionStatusChanged, AddressOf mStnMgr_StationConnectionStatusChanged
-            AddHandler mStnMgr.StationStatusChanged, AddressOf mStnMgr_StationStatusChanged
+                '' Reroute these events from the StationManager directly out the SystemManager so the calling program
+                '' can handle the events directly with less code.
+                AddHandler mStnMgr.StationAdded, AddressOf mStnMgr_StationAdded
+                AddHandler mStnMgr.StationModified, AddressOf mStnMgr_StationModified
+                AddHandler mStnMgr.StationRemoved, AddressOf mStnMgr_StationRemoved
+                AddHandler mStnMgr.StationConnectionStatusChanged, AddressOf mStnMgr_StationConnectionStatusChanged
+                AddHandler mStnMgr.StationStatusChanged, AddressOf mStnMgr_StationStatusChanged
+            End If
             ' Runs after the handlers are attached so that events raised by the first update are
             ' forwarded.
             mStnMgr.Start()
