@@ -46,7 +46,7 @@ Partial Class frmEditStation
         Me.NameLabel.Name = "lblName"
         Me.NameLabel.Size = New System.Drawing.Size(124, 13)
         Me.NameLabel.TabIndex = 0
-        Me.NameLabel.Text = "Station IP Address: "
+        Me.NameLabel.Text = "Station Name: "
         '
         'NameTextBox
         '
@@ -128,7 +128,7 @@ Partial Class frmEditStation
         Me.AliasLabel.Name = "Label1"
         Me.AliasLabel.Size = New System.Drawing.Size(52, 13)
         Me.AliasLabel.TabIndex = 9
-        Me.AliasLabel.Text = "Station: "
+        Me.AliasLabel.Text = "Alias: "
         '
         'AliasNameTextBox
         '
@@ -145,7 +145,7 @@ Partial Class frmEditStation
         Me.EnableAliasCheckBox.Name = "cbEnableStationAlias"
         Me.EnableAliasCheckBox.Size = New System.Drawing.Size(67, 17)
         Me.EnableAliasCheckBox.TabIndex = 11
-        Me.EnableAliasCheckBox.Text = "Station"
+        Me.EnableAliasCheckBox.Text = "Station Alias"
         Me.EnableAliasCheckBox.UseVisualStyleBackColor = True
         '
         'AliasPanel

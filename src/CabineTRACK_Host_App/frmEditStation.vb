@@ -93,6 +93,8 @@ Public Class frmEditStation
 
         If Not String.IsNullOrWhiteSpace(sc.StationAlias) Then
             Me.AliasPanel.Enabled = True
+            ' The alias goes into its box first: CheckedChanged checks the box's text from then on.
+            Me.AliasNameTextBox.Text = sc.StationAlias
             ' Changing Checked from False to True raises CheckedChanged, which creates
             ' validatorAlias and links it to the OK button.
             Me.EnableAliasCheckBox.Checked = True

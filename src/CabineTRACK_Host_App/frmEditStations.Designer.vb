@@ -52,7 +52,7 @@ Partial Class frmEditStations
         'BtnEdit
         '
         Me.BtnEdit.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.BtnEdit.Location = New System.Drawing.Point(292, 186)
+        Me.BtnEdit.Location = New System.Drawing.Point(292, 168)
         Me.BtnEdit.Name = "btnEdit"
         Me.BtnEdit.Size = New System.Drawing.Size(60, 23)
         Me.BtnEdit.TabIndex = 2

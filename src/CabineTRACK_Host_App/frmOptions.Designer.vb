@@ -181,9 +181,10 @@ Partial Class frmOptions
         Me.PanelOptions.Controls.Add(Me.PanelDatabase)
         Me.PanelOptions.Controls.Add(Me.PanelGeneral)
         Me.PanelOptions.Controls.Add(Me.PanelEmailNotification)
-        Me.PanelOptions.Location = New System.Drawing.Point(0, 0)
+        Me.PanelOptions.Controls.Add(Me.PanelSnapshotExport)
+        Me.PanelOptions.Location = New System.Drawing.Point(240, 36)
         Me.PanelOptions.Name = "pnlOptions"
-        Me.PanelOptions.Size = New System.Drawing.Size(244, 370)
+        Me.PanelOptions.Size = New System.Drawing.Size(436, 340)
         Me.PanelOptions.TabIndex = 23
         '
         'PanelDatabase
@@ -193,7 +194,6 @@ Partial Class frmOptions
         Me.PanelDatabase.Controls.Add(Me.TestCabineTrackDbConnStrButton)
         Me.PanelDatabase.Controls.Add(Me.DbNoteLabel)
         Me.PanelDatabase.Controls.Add(Me.DbNoteText)
-        Me.PanelDatabase.Controls.Add(Me.PanelSnapshotExport)
         Me.PanelDatabase.Dock = System.Windows.Forms.DockStyle.Fill
         Me.PanelDatabase.Location = New System.Drawing.Point(412, 4)
         Me.PanelDatabase.Name = "pnlDatabase"
@@ -329,11 +329,11 @@ Partial Class frmOptions
             Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.OptionsTreeView.Location = New System.Drawing.Point(9, 6)
         Me.OptionsTreeView.Name = "tvwOptions"
-        tvw_node_Timer_Setup.Name = "Node1"
+        tvw_node_Timer_Setup.Name = "tvwGeneral"
         tvw_node_Timer_Setup.Text = "Timer Setup"
-        TreeNode1.Name = "Node2"
+        TreeNode1.Name = "tvwDatabase"
         TreeNode1.Text = "Site Info"
-        TreeNode2.Name = "SnapShotExportNode"
+        TreeNode2.Name = "tvwSnapShotExportDB"
         TreeNode2.Text = "Production Data"
         Me.OptionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {tvw_node_Timer_Setup, TreeNode1, TreeNode2})
         Me.OptionsTreeView.Size = New System.Drawing.Size(220, 340)

@@ -109,8 +109,8 @@ Public Class frmOptions
         ' A string that differs from the last accepted one needs the user's Yes. Any other answer
         ' keeps the dialog open with nothing saved. Both sides are trimmed.
         If (Not Me.CabineTrackDbConnStrTextBox.Text.Trim() = Me.strConnStr) AndAlso _
-            (MsgBox("", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "") <> MsgBoxResult.Yes) Then
-            OptionsTreeView.SelectedNode = OptionsTreeView.Nodes("Node2")
+            (MsgBox("The connection string has changed and has not been tested. Save it anyway?", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "") <> MsgBoxResult.Yes) Then
+            OptionsTreeView.SelectedNode = OptionsTreeView.Nodes("tvwDatabase")
             Me.CabineTrackDbConnStrTextBox.Focus()
             Return False
         End If
@@ -154,7 +154,7 @@ Public Class frmOptions
                 conn.Close()
             End Using
 
-            MsgBox("", MsgBoxStyle.Information, "")
+            MsgBox("The connection to the database succeeded.", MsgBoxStyle.Information, "")
             VerifyDbConnection = True
 
         Catch ex As SqlException
@@ -196,7 +196,7 @@ Public Class frmOptions
             Using msg As New MailMessage(strFrom, strTo, strSubject, strBody)
                 Dim client As New SmtpClient(strServer)
                 ' Sends with the current Windows user's credentials.
-                client.UseDefaultCredentials = True
+                client.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
                 client.Send(msg)
             End Using
 
@@ -213,11 +213,11 @@ Public Class frmOptions
 
 
     ''' <summary>
-    ''' Shows the panel whose Name equals the node key minus its first three characters. A key
-    ''' shorter than three characters makes Substring throw.
+    ''' Shows the panel whose Name is "pnl" and the node key minus its first three characters
+    ''' ("tvwDatabase" shows "pnlDatabase"). A key shorter than three characters makes Substring throw.
     ''' </summary>
     Private Sub SwitchOptionsPanel(ByVal node As TreeNode)
-        Dim strPanelName As String = "" & node.Name.Substring(3)
+        Dim strPanelName As String = "pnl" & node.Name.Substring(3)
         ' If no control has that name, or it is not a Panel, the current panel stays shown.
         Dim pnl As Panel = TryCast(Me.PanelOptions.Controls(strPanelName), Panel)
 
