@@ -141,6 +141,9 @@ Public Class DataSnapshotManager
                     Date.Compare(Date.Now, mNextCopyHostTableTime) >= 0 Then
 
                     ' Yes.  Check the timer flag
+                    ' This round serves a pending request; left set, it would start a round on
+                    ' every pass.
+                    mForceSnapshotEvent.Reset()
                     If GetTableSnapshots() Then
                         ' After a full success the next snapshot is due 300000 ms later, which is
                         ' 5 minutes.

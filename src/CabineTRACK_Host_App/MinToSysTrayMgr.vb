@@ -37,14 +37,14 @@ Public Class MinToSysTrayMgr
 
         ' The bold item marks the default action, which matches what a double-click on the icon
         ' does.
-        Dim MaximizeMenuItem As ToolStripMenuItem = New ToolStripMenuItem("", Nothing, New System.EventHandler(AddressOf Me.ShowMainWindow), "")
+        Dim MaximizeMenuItem As ToolStripMenuItem = New ToolStripMenuItem("&Restore", Nothing, New System.EventHandler(AddressOf Me.ShowMainWindow), "")
         Dim old_font As Font = MaximizeMenuItem.Font
         MaximizeMenuItem.Font = New Font(old_font, FontStyle.Bold)
         SysTrayMenu.Items.Add(MaximizeMenuItem)
 
-        SysTrayMenu.Items.Add("", Nothing, New System.EventHandler(AddressOf Me.HideMainWindow))
+        SysTrayMenu.Items.Add("&Hide", Nothing, New System.EventHandler(AddressOf Me.HideMainWindow))
         SysTrayMenu.Items.Add(New System.Windows.Forms.ToolStripSeparator)
-        SysTrayMenu.Items.Add("", Nothing, New System.EventHandler(AddressOf Me.ExitApplication))
+        SysTrayMenu.Items.Add("E&xit", Nothing, New System.EventHandler(AddressOf Me.ExitApplication))
 
 
         components = New System.Windows.Forms.NotifyIcon()
@@ -226,11 +226,9 @@ Public Class MinToSysTrayMgr
         If InstalledForm Is Nothing Then Exit Sub
 
         If Not InstalledForm.Visible Then
+            ' A hidden form has no taskbar button. ShowInTaskbar is left alone: under Mono a change
+            ' to it makes the window again, which loses its on-top state and raises Load again.
             InstalledForm.Visible = True
-            InstalledForm.ShowInTaskbar = True
-            ' The border is always restored to Sizable, whatever style the form had before it was
-            ' hidden.
-            InstalledForm.FormBorderStyle = FormBorderStyle.Sizable
         End If
 
         If InstalledForm.WindowState <> System.Windows.Forms.FormWindowState.Normal Then
@@ -251,15 +249,13 @@ Public Class MinToSysTrayMgr
         If Not _enabled Then Exit Sub
 
         If InstalledForm.WindowState <> FormWindowState.Minimized Then
-            ' Minimizing raises SizeChanged, which calls HideForm again while ShowInTaskbar is
-            ' still True. The guards below make that nested call finish the job, and this outer
+            ' Minimizing raises SizeChanged, which calls HideForm again while the form is still
+            ' visible. The guards below make that nested call finish the job, and this outer
             ' call then skips it.
             InstalledForm.WindowState = FormWindowState.Minimized
         End If
 
         If InstalledForm.Visible Then
-            InstalledForm.FormBorderStyle = FormBorderStyle.None
-            InstalledForm.ShowInTaskbar = False
             InstalledForm.Visible = False
         End If
 
@@ -296,11 +292,12 @@ Public Class MinToSysTrayMgr
 
     Private Sub ExitApplication(ByVal sender As Object, ByVal e As System.EventArgs)
         If InstalledForm Is Nothing Then Exit Sub
-        ' Application.Exit raises FormClosing before it returns. The flag makes the closing
+        ' Close raises FormClosing before it returns (Mono's Application.Exit closes no hidden
+        ' form, and the program would end with its form never closed). The flag makes the closing
         ' handler let that close through, and resetting it afterwards means later user closes
         ' still go to the tray.
         Me.ProgramInitiatedClose = True
-        Application.Exit()
+        InstalledForm.Close()
         Me.ProgramInitiatedClose = False
     End Sub
 
@@ -310,13 +307,13 @@ Public Class MinToSysTrayMgr
 
         Select Case CType(InstalledForm.WindowState, System.Windows.Forms.FormWindowState)
             Case FormWindowState.Minimized
-                ' ShowInTaskbar is False only while the form sits in the tray. It is the marker
-                ' that stops Show and Hide from re-entering each other through SizeChanged.
-                If InstalledForm.ShowInTaskbar Then
+                ' The form is hidden only while it sits in the tray. It is the marker that stops
+                ' Show and Hide from re-entering each other through SizeChanged.
+                If InstalledForm.Visible Then
                     HideForm()
                 End If
             Case Else
-                If Not InstalledForm.ShowInTaskbar Then
+                If Not InstalledForm.Visible Then
                     ShowForm()
                 End If
         End Select
@@ -341,6 +338,9 @@ Public Class MinToSysTrayMgr
             ' This detaches from the closed form and hides the icon so it does not linger in the
             ' tray.
             Uninstall()
+            ' Disposed now: under Mono its finalizer, run after the display is closed, fails or
+            ' never ends, and the process does not exit.
+            components.Dispose()
         End If
     End Sub
 #End Region

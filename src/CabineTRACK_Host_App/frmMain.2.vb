@@ -45,6 +45,9 @@ Partial Public Class frmMain
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         MyBase.OnLoad(e)
+        ' Mono raises Load again each time the window is made again (the tray manager's hide and
+        ' show do that): the window and services are set up once.
+        If _minToSysTrayManager IsNot Nothing Then Return
         RestoreWindowState()
         KeepWindowOnTop = My.Settings.KeepWindowOnTop
         _minToSysTrayManager = New MinToSysTrayMgr(Me, My.Settings.MinimizeToSysTray)
@@ -260,9 +263,18 @@ Partial Public Class frmMain
         End If
     End Sub
     ''' <summary>
-    ''' Stops the data snapshot thread.
+    ''' Stops the data snapshot thread and detaches the station list: the station service's
+    ''' shutdown raises StationRemoved, whose Invoke would wait on this thread until StopAll's
+    ''' timeout.
     ''' </summary>
     Private Sub stopThreads()
+        If _stationWatcher IsNot Nothing Then
+            RemoveHandler _stationWatcher.StationAdded, AddressOf OnStationAdded
+            RemoveHandler _stationWatcher.StationModified, AddressOf OnStationChanged
+            RemoveHandler _stationWatcher.StationRemoved, AddressOf OnStationRemoved
+            RemoveHandler _stationWatcher.StationConnectionStatusChanged, AddressOf OnStationConnectionChanged
+            RemoveHandler _stationWatcher.StationStatusChanged, AddressOf OnStationStatusChanged
+        End If
         If _snapshotManager IsNot Nothing Then
             _snapshotManager.Stop()
             _snapshotManager.WaitForExit(5000)
@@ -277,7 +289,7 @@ Partial Public Class frmMain
         MessageBox.Show(String.Join(Environment.NewLine, {
             My.Application.Info.ProductName & " " & My.Application.Info.Version.ToString(),
             "",
-            "The list shows each configured station: its name, description and IP address, whether it is enabled,",
+            "The list shows each configured station: its name, description and IP address, whether it is enabled, " &
             "available and running, and whether its reader is on line. Stations connect to this host by themselves.",
             "",
             "Tools > Edit Stations: add, edit, delete and order the stations.",

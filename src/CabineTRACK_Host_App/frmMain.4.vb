@@ -46,7 +46,8 @@ Partial Class frmMain
             My.Settings.Bounds = Me.Bounds
         End If
 
-        My.Settings.WindowState = Me.WindowState
+        ' A window closed from the tray is minimized: it starts again as a normal window, not hidden.
+        My.Settings.WindowState = If(Me.WindowState = FormWindowState.Minimized, FormWindowState.Normal, Me.WindowState)
 
         My.Settings.Save()
     End Sub
@@ -54,7 +55,11 @@ Partial Class frmMain
     ''' <summary>Sets the form's location and/or size according to the user's previous preferences.</summary>
     Protected Sub RestoreWindowState()
         ' Empty bounds are skipped, so the designer's size and location stay.
-        If Not My.Settings.Bounds.IsEmpty Then Me.Bounds = My.Settings.Bounds
+        ' Manual, or a CenterScreen start moves the restored bounds to the middle once shown.
+        If Not My.Settings.Bounds.IsEmpty Then
+            Me.StartPosition = FormStartPosition.Manual
+            Me.Bounds = My.Settings.Bounds
+        End If
 
         Me.WindowState = My.Settings.WindowState
     End Sub
