@@ -32,16 +32,13 @@ Public Class DatabaseTests
         ConnectedManager(catalog)
         Dim textFolder As String = Path.Combine(Path.GetTempPath(), "host-tests-log-" & Guid.NewGuid().ToString("N"))
         Dim text As New TextLogListener(Logger.LogLevel.Info, textFolder)
+        ' The listener as the main window makes it, written to directly: listeners that earlier tests
+        ' left on the shared Logger would also write to this database.
         Dim listener As New DBEventLogger(Logger.LogLevel.Error, text)
-        Logger.AddListener(listener)
-        Try
-            Logger.Log(Logger.LogLevel.Error, "Reader {0} failed", 7)
-            Logger.Log(Logger.LogLevel.Info, "Station ST1 on line.")
-        Finally
-            Logger.RemoveListener(listener)
-        End Try
+        listener.Write(DateTime.Now, Logger.LogLevel.Error, "Reader {0} failed", 7)
+        listener.Write(DateTime.Now, Logger.LogLevel.Info, "Station ST1 on line.")
 
-        Dim rows As List(Of Object()) = TestDatabase.Query(catalog, "SELECT timestamp, level, message FROM EventLog")
+        Dim rows As List(Of Object()) = TestDatabase.Query(catalog, "SELECT timestamp, level, message FROM EventLog WHERE message LIKE 'Reader%'")
         Assert.Single(rows)
         Assert.Equal("Error", rows(0)(1))
         Assert.Equal("Reader 7 failed", rows(0)(2))

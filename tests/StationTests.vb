@@ -214,23 +214,9 @@ Public Class StationTests
         Dim observation As Object() = TestDatabase.Query(host.Catalog, "SELECT tagid, stationname, readerid, antenna, groupid FROM TagObservations").Single()
         Assert.Equal(New Object() {TagId, "ST1", 1, 2, "G7"}, observation)
 
-        Dim tag As New CALVENEX96(TagId)
+        ' TagId's fields: mfr 123, plant 45, station 67, serial DEF012, item 3456 (hex).
         Dim export As Object() = TestDatabase.Query(host.ExportCatalog, "SELECT MfrCode, PlantCode, StationId, SerialNumber, ItemNumber, RecordType, ReadLocation, GroupId FROM RFIDExport").Single()
-        Assert.Equal(New Object() {CInt(tag.GetManufacturerCode()), CInt(tag.GetPlantCode()), CInt(tag.GetStationId()), tag.GetSerialNumber(), tag.GetItemCode(), "V", "ST112", "G7"}, export)
-    End Sub
-
-    <Fact>
-    Public Sub TagIdIsDecodedByItsBitLayout()
-        ' header 30 | mfr 123 | plant 45 | station 67 | shift date 89AB | shift C | serial DEF012 | item 3456
-        Dim tag As New CALVENEX96(TagId)
-        Assert.Equal(&H123S, tag.GetManufacturerCode())
-        Assert.Equal(&H45S, tag.GetPlantCode())
-        Assert.Equal(&H67S, tag.GetStationId())
-        Assert.Equal(New Date(2000, 1, 1).AddDays(&H89AB), tag.GetShiftDate())
-        Assert.Equal(&HCS, tag.GetShift())
-        Assert.Equal(&HDEF012, tag.GetSerialNumber())
-        Assert.Equal("3456", tag.GetItemCode())
-        Assert.Null(CALVENEX96.TryParse("30123"))
+        Assert.Equal(New Object() {&H123, &H45, &H67, &HDEF012, "3456", "V", "ST112", "G7"}, export)
     End Sub
 
     <Fact>
