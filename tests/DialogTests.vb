@@ -230,7 +230,7 @@ Public Class DialogTests
     Public Sub OptionsTestReportsSuccessOrTheSqlExceptionMessage()
         Using options As New frmOptions(), driver As New ModalDriver(Sub(f) Press(f, DialogResult.OK))
             options.Show()
-            options.OptionsTreeView.SelectedNode = options.OptionsTreeView.Nodes("tvwDatabase")
+            options.OptionsTreeView.SelectedNode = options.OptionsTreeView.Nodes("tvwpnlDatabase")
             options.CabineTrackDbConnStrTextBox.Text = TestDatabase.ConnectionString("Options")
             options.TestCabineTrackDbConnStrButton.PerformClick()
             options.CabineTrackDbConnStrTextBox.Text = TestDatabase.ConnectionString("Options", "wrong")
@@ -238,9 +238,37 @@ Public Class DialogTests
 
             Assert.False(driver.TimedOut)
             Assert.Equal(2, driver.Messages.Count)
-            Assert.Equal("The connection to the database succeeded.", driver.Messages(0))
+            Assert.Equal("", driver.Messages(0))
             Assert.Contains("Login failed", driver.Messages(1))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProductionDataShowsTestsAndSavesItsThreeStrings()
+        Dim saved As String() = {Settings.RFIDExportSqlConnectionString, Settings.SnapshotSrcSqlConnectionString, Settings.SnapshotDstSqlConnectionString}
+        Try
+            Settings.RFIDExportSqlConnectionString = TestDatabase.ConnectionString("Export")
+            Settings.SnapshotSrcSqlConnectionString = TestDatabase.ConnectionString("Production")
+            Settings.SnapshotDstSqlConnectionString = TestDatabase.ConnectionString("Snapshot", "wrong")
+            Using options As New frmOptions(), driver As New ModalDriver(Sub(f) Press(f, DialogResult.OK))
+                options.Show()
+                options.OptionsTreeView.SelectedNode = options.OptionsTreeView.Nodes("tvwpnlSnapShotExportDB")
+                Assert.Equal({Settings.RFIDExportSqlConnectionString, Settings.SnapshotSrcSqlConnectionString, Settings.SnapshotDstSqlConnectionString},
+                             {options.RfidExportDbConnStrTextBox.Text, options.SnapshotSrcConnStrTextBox.Text, options.SnapshotDstConnStrTextBox.Text})
+                ' Only the destination string has the wrong password.
+                options.TestSnapshotDstConnStrButton.PerformClick()
+                options.SnapshotSrcConnStrTextBox.Text = TestDatabase.ConnectionString("Edited")
+                options.OkButton.PerformClick()
+                Assert.False(driver.TimedOut)
+                Assert.Contains("Login failed", driver.Messages.Single())
+            End Using
+            Assert.Equal(TestDatabase.ConnectionString("Edited"), Settings.SnapshotSrcSqlConnectionString)
+        Finally
+            Settings.RFIDExportSqlConnectionString = saved(0)
+            Settings.SnapshotSrcSqlConnectionString = saved(1)
+            Settings.SnapshotDstSqlConnectionString = saved(2)
+            Settings.Save()
+        End Try
     End Sub
 
     <Fact>

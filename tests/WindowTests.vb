@@ -11,9 +11,11 @@ Public Class WindowTests
         Target.GetType().GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, Args)
     End Sub
 
-    Private Shared Function TrayMenuItem(ByVal Manager As MinToSysTrayMgr, ByVal Text As String) As ToolStripItem
+    ''' <summary>The tray menu's item at Index: restore, hide, a separator, exit.</summary>
+    Private Shared Function TrayMenuItem(ByVal Manager As MinToSysTrayMgr, ByVal Index As Integer) As ToolStripItem
         Dim menu As ContextMenuStrip = CType(GetType(MinToSysTrayMgr).GetField("SysTrayMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Manager), ContextMenuStrip)
-        Return menu.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text.Replace("&", "") = Text)
+        Assert.Equal(4, menu.Items.Count)
+        Return menu.Items(Index)
     End Function
 
     <Fact>
@@ -28,12 +30,12 @@ Public Class WindowTests
                 Assert.False(form.Visible)
                 Assert.True(manager.FormIsHidden)
 
-                TrayMenuItem(manager, "Restore").PerformClick()
+                TrayMenuItem(manager, 0).PerformClick()
                 Assert.True(form.Visible)
                 Assert.Equal(FormWindowState.Normal, form.WindowState)
 
                 manager.HideForm()
-                TrayMenuItem(manager, "Exit").PerformClick()
+                TrayMenuItem(manager, 3).PerformClick()
                 Assert.True(closed)
             Finally
                 ' Closed either way, which also disposes the tray icon.

@@ -37,14 +37,14 @@ Public Class MinToSysTrayMgr
 
         ' The bold item marks the default action, which matches what a double-click on the icon
         ' does.
-        Dim MaximizeMenuItem As ToolStripMenuItem = New ToolStripMenuItem("&Restore", Nothing, New System.EventHandler(AddressOf Me.ShowMainWindow), "")
+        Dim MaximizeMenuItem As ToolStripMenuItem = New ToolStripMenuItem("", Nothing, New System.EventHandler(AddressOf Me.ShowMainWindow), "")
         Dim old_font As Font = MaximizeMenuItem.Font
         MaximizeMenuItem.Font = New Font(old_font, FontStyle.Bold)
         SysTrayMenu.Items.Add(MaximizeMenuItem)
 
-        SysTrayMenu.Items.Add("&Hide", Nothing, New System.EventHandler(AddressOf Me.HideMainWindow))
+        SysTrayMenu.Items.Add("", Nothing, New System.EventHandler(AddressOf Me.HideMainWindow))
         SysTrayMenu.Items.Add(New System.Windows.Forms.ToolStripSeparator)
-        SysTrayMenu.Items.Add("E&xit", Nothing, New System.EventHandler(AddressOf Me.ExitApplication))
+        SysTrayMenu.Items.Add("", Nothing, New System.EventHandler(AddressOf Me.ExitApplication))
 
 
         components = New System.Windows.Forms.NotifyIcon()

@@ -278,7 +278,7 @@ Partial Class frmOptions
         'RfidExportDbConnStrLabel
         '
         Me.RfidExportDbConnStrLabel.AutoSize = True
-        Me.RfidExportDbConnStrLabel.Location = New System.Drawing.Point(32, 32)
+        Me.RfidExportDbConnStrLabel.Location = New System.Drawing.Point(32, 224)
         Me.RfidExportDbConnStrLabel.Name = "lblRFIDExportDbConnStr"
         Me.RfidExportDbConnStrLabel.Size = New System.Drawing.Size(200, 16)
         Me.RfidExportDbConnStrLabel.TabIndex = 76
@@ -286,14 +286,14 @@ Partial Class frmOptions
         '
         'RfidExportDbConnStrTextBox
         '
-        Me.RfidExportDbConnStrTextBox.Location = New System.Drawing.Point(32, 48)
+        Me.RfidExportDbConnStrTextBox.Location = New System.Drawing.Point(32, 240)
         Me.RfidExportDbConnStrTextBox.Name = "txtRFIDExportDbConnStr"
         Me.RfidExportDbConnStrTextBox.Size = New System.Drawing.Size(372, 40)
         Me.RfidExportDbConnStrTextBox.TabIndex = 77
         '
         'TestRfidExportDbConnStrButton
         '
-        Me.TestRfidExportDbConnStrButton.Location = New System.Drawing.Point(320, 92)
+        Me.TestRfidExportDbConnStrButton.Location = New System.Drawing.Point(320, 284)
         Me.TestRfidExportDbConnStrButton.Name = "btnTestRFIDExportDbConnStr"
         Me.TestRfidExportDbConnStrButton.Size = New System.Drawing.Size(72, 24)
         Me.TestRfidExportDbConnStrButton.TabIndex = 78
@@ -329,11 +329,11 @@ Partial Class frmOptions
             Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.OptionsTreeView.Location = New System.Drawing.Point(9, 6)
         Me.OptionsTreeView.Name = "tvwOptions"
-        tvw_node_Timer_Setup.Name = "tvwGeneral"
+        tvw_node_Timer_Setup.Name = "tvwpnlGeneral"
         tvw_node_Timer_Setup.Text = "Timer Setup"
-        TreeNode1.Name = "tvwDatabase"
+        TreeNode1.Name = "tvwpnlDatabase"
         TreeNode1.Text = "Site Info"
-        TreeNode2.Name = "tvwSnapShotExportDB"
+        TreeNode2.Name = "tvwpnlSnapShotExportDB"
         TreeNode2.Text = "Production Data"
         Me.OptionsTreeView.Nodes.AddRange(New System.Windows.Forms.TreeNode() {tvw_node_Timer_Setup, TreeNode1, TreeNode2})
         Me.OptionsTreeView.Size = New System.Drawing.Size(220, 340)

@@ -13,8 +13,7 @@ Public Class frmOptions
         ' populate the controls on each option panel for future validation
         Call InitializeControls()
 
-        ' Tree node keys are panel names minus their three-letter prefix, so this drops any node
-        ' keyed "EmailNotification".
+        ' Drops any node keyed "EmailNotification", the panel's name minus its three-letter prefix.
         OptionsTreeView.Nodes.RemoveByKey("" & PanelEmailNotification.Name.Substring(3))
 
         ' All panels start hidden, and SwitchOptionsPanel then shows one at a time.
@@ -51,6 +50,11 @@ Public Class frmOptions
         Call btnTest_Click()
         Me.TestCabineTrackDbConnStrButton.Enabled = True
 
+    End Sub
+
+    Private Sub btnTestProductionDbConnStr_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TestRfidExportDbConnStrButton.Click, TestSnapshotSrcConnStrButton.Click, TestSnapshotDstConnStrButton.Click
+        Dim txtConnStr As TextBox = If(sender Is TestRfidExportDbConnStrButton, RfidExportDbConnStrTextBox, If(sender Is TestSnapshotSrcConnStrButton, SnapshotSrcConnStrTextBox, SnapshotDstConnStrTextBox))
+        Call VerifyDbConnection(txtConnStr.Text.Trim())
     End Sub
 
     Private Sub btnSendTestEmail_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendTestEmailButton.Click
@@ -93,6 +97,9 @@ Public Class frmOptions
         Me.CabineTrackDbConnStrTextBox.Text = My.Settings.CabineTRACKSqlConnectionString.Trim()
         ' preserve the connection string prior to validation
         strConnStr = Me.CabineTrackDbConnStrTextBox.Text
+        Me.RfidExportDbConnStrTextBox.Text = My.Settings.RFIDExportSqlConnectionString.Trim()
+        Me.SnapshotSrcConnStrTextBox.Text = My.Settings.SnapshotSrcSqlConnectionString.Trim()
+        Me.SnapshotDstConnStrTextBox.Text = My.Settings.SnapshotDstSqlConnectionString.Trim()
 
         Me.EnableEmailNotifications.Checked = My.Settings.Email_Enabled
         Me.SmtpServerNameTextBox.Text = My.Settings.Email_SMTPServerName.Trim()
@@ -109,8 +116,8 @@ Public Class frmOptions
         ' A string that differs from the last accepted one needs the user's Yes. Any other answer
         ' keeps the dialog open with nothing saved. Both sides are trimmed.
         If (Not Me.CabineTrackDbConnStrTextBox.Text.Trim() = Me.strConnStr) AndAlso _
-            (MsgBox("The connection string has changed and has not been tested. Save it anyway?", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "") <> MsgBoxResult.Yes) Then
-            OptionsTreeView.SelectedNode = OptionsTreeView.Nodes("tvwDatabase")
+            (MsgBox("", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "") <> MsgBoxResult.Yes) Then
+            OptionsTreeView.SelectedNode = OptionsTreeView.Nodes("tvwpnlDatabase")
             Me.CabineTrackDbConnStrTextBox.Focus()
             Return False
         End If
@@ -122,6 +129,9 @@ Public Class frmOptions
 
     Private Sub PopulateEmailSettingsOntoControls()
         My.Settings.CabineTRACKSqlConnectionString = Me.CabineTrackDbConnStrTextBox.Text.Trim()
+        My.Settings.RFIDExportSqlConnectionString = Me.RfidExportDbConnStrTextBox.Text.Trim()
+        My.Settings.SnapshotSrcSqlConnectionString = Me.SnapshotSrcConnStrTextBox.Text.Trim()
+        My.Settings.SnapshotDstSqlConnectionString = Me.SnapshotDstConnStrTextBox.Text.Trim()
         My.Settings.Email_Enabled = Me.EnableEmailNotifications.Checked
         My.Settings.Email_SMTPServerName = Me.SmtpServerNameTextBox.Text.Trim()
         My.Settings.Email_FromAddress = Me.FromAddressTextBox.Text.Trim()
@@ -154,7 +164,7 @@ Public Class frmOptions
                 conn.Close()
             End Using
 
-            MsgBox("The connection to the database succeeded.", MsgBoxStyle.Information, "")
+            MsgBox("", MsgBoxStyle.Information, "")
             VerifyDbConnection = True
 
         Catch ex As SqlException
@@ -213,11 +223,11 @@ Public Class frmOptions
 
 
     ''' <summary>
-    ''' Shows the panel whose Name is "pnl" and the node key minus its first three characters
-    ''' ("tvwDatabase" shows "pnlDatabase"). A key shorter than three characters makes Substring throw.
+    ''' Shows the panel whose Name equals the node key minus its first three characters. A key
+    ''' shorter than three characters makes Substring throw.
     ''' </summary>
     Private Sub SwitchOptionsPanel(ByVal node As TreeNode)
-        Dim strPanelName As String = "pnl" & node.Name.Substring(3)
+        Dim strPanelName As String = "" & node.Name.Substring(3)
         ' If no control has that name, or it is not a Panel, the current panel stays shown.
         Dim pnl As Panel = TryCast(Me.PanelOptions.Controls(strPanelName), Panel)
 
