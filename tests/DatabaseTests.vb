@@ -46,6 +46,11 @@ Public Class DatabaseTests
         Dim textLog As String = File.ReadAllText(text.FilePath)
         Assert.Contains("Station ST1 on line.", textLog)
         Assert.DoesNotContain("Reader 7 failed", textLog)
+
+        ' A row that can't be written goes to the text log instead.
+        TestDatabase.Execute(catalog, "DROP TABLE EventLog")
+        listener.Write(DateTime.Now, Logger.LogLevel.Error, "Reader {0} lost", 8)
+        Assert.Contains("Reader 8 lost", File.ReadAllText(text.FilePath))
     End Sub
 
     <Fact>
@@ -69,9 +74,14 @@ Public Class DatabaseTests
         Assert.Contains("NoSuchTable", ex.Message)
         Assert.True(db.IsConnected)
 
-        ' The manager's own error path: a failed update answers without throwing.
+        ' The manager's own error paths: a failed statement answers False without throwing.
+        Dim station As New StationConfig With {.Name = "ST1", .Description = "", .IPAddress = "127.0.0.2"}
+        Assert.True(db.AddStation(station, 0))
+        Assert.False(db.AddStation(station, 0))
         TestDatabase.Execute(catalog, "DROP TABLE Stations")
         Assert.Empty(db.GetStationList())
+        Assert.False(db.UpdateStation(station))
+        Assert.False(db.DeleteStation("ST1"))
         Assert.True(db.IsConnected)
     End Sub
 

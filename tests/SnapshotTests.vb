@@ -27,6 +27,9 @@ Public Class SnapshotTests
             TestDatabase.Execute(src, "UPDATE Parts SET Qty = 5 WHERE PartId = 1; DELETE FROM Parts WHERE PartId = 2")
             manager.PerformDataSnapshotNow()
             Assert.True(TestDatabase.WaitUntil(Function() Rows(dst).SequenceEqual({"1|Door|5"})))
+            ' A request is served once: the next change waits for the next round.
+            TestDatabase.Execute(src, "UPDATE Parts SET Qty = 6 WHERE PartId = 1")
+            Assert.False(TestDatabase.WaitUntil(Function() Not Rows(dst).SequenceEqual({"1|Door|5"}), 1000))
         Finally
             manager.Stop()
             Assert.True(manager.WaitForExit(5000))

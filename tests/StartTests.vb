@@ -2,6 +2,15 @@ Imports CabineTRACK_Host_App
 
 Public Class StartTests
 
+    ''' <summary>Runs the window's messages until the condition holds or the timeout passes.</summary>
+    Private Shared Sub PumpUntil(ByVal Condition As Func(Of Boolean), ByVal TimeoutMs As Integer)
+        Dim deadline As DateTime = DateTime.Now.AddMilliseconds(TimeoutMs)
+        While Not Condition() AndAlso DateTime.Now < deadline
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+    End Sub
+
     <Fact>
     Public Sub MainFormHasTheStationListStatusLabelAndCheckBoxes()
         Using form As New frmMain()
@@ -29,14 +38,18 @@ Public Class StartTests
         Try
             Using form As New frmMain()
                 form.Show()
-                Dim deadline As DateTime = DateTime.Now.AddSeconds(10)
-                While form.StationList.Items.Count < 2 AndAlso DateTime.Now < deadline
-                    Application.DoEvents()
-                    Thread.Sleep(20)
-                End While
+                PumpUntil(Function() form.StationList.Items.Count >= 2, 10000)
                 Assert.Equal({"ST1", "ST2"}, form.StationList.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(n) n).ToArray())
                 Assert.Equal("127.0.0.3", form.StationList.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "ST2").SubItems(2).Text)
                 Assert.Equal(Drawing.SystemColors.Control, form.StatusLabel.BackColor)
+
+                ' Set up again (as after Options with a failing connection), a new station is listed once.
+                form.GetType().GetMethod("InitializeServices", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, Nothing)
+                TestDatabase.Execute(catalog, "INSERT INTO Stations VALUES ('ST3', 'Spare', '127.0.0.4', NULL)")
+                form.RefreshMenuItem.PerformClick()
+                PumpUntil(Function() form.StationList.Items.Count >= 3, 10000)
+                PumpUntil(Function() False, 500)
+                Assert.Equal({"ST1", "ST2", "ST3"}, form.StationList.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).OrderBy(Function(n) n).ToArray())
                 form.Close()
             End Using
         Finally

@@ -71,15 +71,17 @@ Public Class StationTests
                 stream.Write(packet, 10, packet.Length - 10)
                 Dim bad As Byte() = Encoding.ASCII.GetBytes("<DATA>8>1x" & vbLf)
                 stream.Write(bad, 0, bad.Length)
-                Dim good As Byte() = XmlPacket(9, "abc")
+                ' A one-byte payload, then a packet right behind it.
+                Dim good As Byte() = XmlPacket(9, "abc").Concat(XmlPacket(10, "x")).Concat(XmlPacket(11, "def")).ToArray()
                 stream.Write(good, 0, good.Length)
 
-                Dim acks As String = ReadUntil(stream, "<HOST_ACK>65>1<7", "<HOST_ACK>65>1<9")
+                Dim acks As String = ReadUntil(stream, "<HOST_ACK>65>1<7", "<HOST_ACK>65>1<9", "<HOST_ACK>65>2<11")
                 Assert.Contains("<HOST_ACK>65>1<7", acks)
                 Assert.Contains("<HOST_ACK>65>1<9", acks)
+                Assert.Contains("<HOST_ACK>65>2<11", acks)
                 Assert.DoesNotContain("<HOST_ACK>65>1<8", acks)
-                Assert.True(TestDatabase.WaitUntil(Function() received.Count >= 2))
-                Assert.Equal({"<STATUS/>", "abc"}, received.ToArray())
+                Assert.True(TestDatabase.WaitUntil(Function() received.Count >= 4))
+                Assert.Equal({"<STATUS/>", "abc", "x", "def"}, received.ToArray())
             Finally
                 comm.Shutdown()
             End Try
@@ -226,6 +228,7 @@ Public Class StationTests
         App.Configuration.Email_SMTPServerName = "127.0.0.1"
         App.Configuration.Email_FromAddress = "host@example.com"
         App.Configuration.Email_ToAddress = "operator@example.com"
+        Dim closes As Integer = host.ConnectionChanges.Where(Function(c) c = "ST1 False").Count()
         Try
             Using station As TcpClient = host.ConnectXml("127.0.0.2")
                 Dim packet As Byte() = XmlPacket(1, Environs(True, True, False))
@@ -235,6 +238,8 @@ Public Class StationTests
         Finally
             App.Configuration.Email_Enabled = False
         End Try
+        ' The station's close is seen.
+        Assert.True(TestDatabase.WaitUntil(Function() host.ConnectionChanges.Where(Function(c) c = "ST1 False").Count() > closes))
         Dim message As String = mail.Result
         Assert.Contains("Station name: ST1", message)
         Assert.Contains("*Station connection: On line", message)

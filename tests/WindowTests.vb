@@ -43,6 +43,15 @@ Public Class WindowTests
                 If Not closed Then form.Close()
             End Try
         End Using
+
+        ' Installed disabled, the form is not hidden to the tray (what a minimize would do).
+        Using form As New Form() With {.Text = "No tray"}
+            form.Show()
+            Dim manager As New MinToSysTrayMgr(form, False) With {.MinimizeOnClose = False}
+            manager.HideForm()
+            Assert.True(form.Visible)
+            form.Close()
+        End Using
     End Sub
 
     <Fact>

@@ -84,7 +84,7 @@ Namespace App
 
                             Dim objAssembly As [Assembly] = [Assembly].GetExecutingAssembly()
 
-                            Dim strAssemblyPath As String = Path.Combine(Path.GetDirectoryName(objAssembly.CodeBase), objAssemblies(k))
+                            Dim strAssemblyPath As String = Path.Combine(Path.GetDirectoryName(objAssembly.Location), objAssemblies(k))
 
                             ' An existing file is never overwritten, so a newer embedded copy is
                             ' written only after the old file is gone. Any failure is swallowed
@@ -99,17 +99,17 @@ Namespace App
 
                                     If String.Equals(strResourceName, objAssemblies(k + EmbeddedResourceReader.ReadInt32(6508))) Then
 
-                                        Dim stmResource As Stream = objAssembly.GetManifestResourceStream(strResourceName)
+                                        Using stmResource As Stream = objAssembly.GetManifestResourceStream(strResourceName)
 
-                                        Dim abData As Byte() = ResourceStreamReader.ReadBytes(EmbeddedResourceReader.ReadInt32(6512), stmResource)
+                                            Dim abData As Byte() = ResourceStreamReader.ReadBytes(EmbeddedResourceReader.ReadInt32(6512), stmResource)
 
-                                        Using stmFile As New FileStream(strAssemblyPath, CType(EmbeddedResourceReader.ReadInt32(6516), FileMode), CType(EmbeddedResourceReader.ReadInt32(6520), FileAccess))
+                                            Using stmFile As New FileStream(strAssemblyPath, CType(EmbeddedResourceReader.ReadInt32(6516), FileMode), CType(EmbeddedResourceReader.ReadInt32(6520), FileAccess))
 
-                                            stmFile.Write(abData, EmbeddedResourceReader.ReadInt32(6524), abData.Length)
+                                                stmFile.Write(abData, EmbeddedResourceReader.ReadInt32(6524), abData.Length)
+
+                                            End Using
 
                                         End Using
-
-                                        stmResource.Close()
 
                                     End If
 
@@ -293,7 +293,7 @@ Namespace App
 
                             If abSymbols IsNot Nothing Then
 
-                                Dim strSymbolPath As String = LoadAssemblyUsingLoadedConfig(abData, strAssemblyPath, strVersion, EmbeddedStringReader.ReadString(19591))
+                                Dim strSymbolPath As String = LoadAssemblyUsingLoadedConfig(abSymbols, strAssemblyPath, strVersion, EmbeddedStringReader.ReadString(19591))
 
                             End If
 

@@ -53,7 +53,7 @@ Public Class AppConfig
     ''' </summary>
     Private Const d_SnapshotSrcSqlIntegratedSecurity As Boolean = False
     Private Const d_SnapshotSrcSqlUser As String = "sqluser"
-    Private Const d_SnapshotSrcSqlPassword As String = "<password>"
+    Private Const d_SnapshotSrcSqlPassword As String = ""
     ''' <summary>
     ''' ".\SQLExpress" is the SQLExpress named instance on the local machine.
     ''' </summary>
@@ -70,7 +70,7 @@ Public Class AppConfig
     Private Const d_ExportSqlInitialCatalog As String = "CabineTRACKWork"
     Private Const d_ExportSqlIntegratedSecurity As Boolean = False
     Private Const d_ExportSqlUser As String = "sqluser"
-    Private Const d_ExportSqlPassword As String = "<password>"
+    Private Const d_ExportSqlPassword As String = ""
     Private Const d_CabineTrackSqlDataSource As String = ".\SQLExpress"
     Private Const d_CabineTrackSqlInitialCatalog As String = "CabineTRACK"
     ''' <summary>

@@ -60,7 +60,7 @@ End Sub
       Catch ex As Exception
          Logger.Log(Logger.LogLevel.Low, My.Resources.Msg_ErrorSavingToDatabase, ex)
       End Try
-      Return True
+      Return False
 	End Function
    'Update information about a station that already exists in the database
    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)> _
@@ -78,7 +78,7 @@ End Sub
       Catch ex As Exception
          Logger.Log(Logger.LogLevel.Low, My.Resources.Msg_ErrorSavingToDatabase, ex)
       End Try
-      Return True
+      Return False
 	End Function
    'Add a new station to the database
    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)> _
@@ -99,7 +99,7 @@ End Sub
 		Catch ex As Exception
          Logger.Log(Logger.LogLevel.Low, My.Resources.Msg_ErrorDeletingStationFromIGS, ex)
 		End Try
-      Return True
+      Return False
 	End Function
    'Insert a tag observation into the database
    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)> _
@@ -182,7 +182,7 @@ End Sub
 		Catch ex As Exception
 			Logger.Log(Logger.LogLevel.Low, My.Resources.Msg_ErrorSavingToDatabase, ex)
 		End Try
-		Return True
+		Return False
 	End Function
 #End Region
    'Try to connect to the database

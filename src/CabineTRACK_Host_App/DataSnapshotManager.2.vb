@@ -125,6 +125,8 @@ Public Class DataSnapshotManager
             Dim DstSqlConn As SqlConnection
 
             mCopyingTables = True
+            ' This round serves a pending request; left set, it would start a round on every pass.
+            mForceSnapshotEvent.Reset()
             NumFailed = 0
             ' The lock is held for the whole copy, so the table list and connection strings cannot
             ' change mid-run.

@@ -184,37 +184,40 @@ Public Class DataSnapshotManager
             SyncLock mLockObject
                 ' The connection strings and table list are read under the lock, so they cannot
                 ' change partway through a snapshot.
-                Dim SrcConn As New SqlClient.SqlConnection(mSrcSqlConnStr)
-                Try
-                    SrcConn.Open()
-                Catch ex As Exception
-                    Log(LogLevel.Minimal, "TABLE SNAPSHOT ERROR:  Error opening the source table connection, {0}", ex)
-                    ' The outer Finally still runs on this early return, so CopyingTables is
-                    ' cleared.
-                    Return False
-                End Try
+                ' Both connections are closed when the round ends, early returns included.
+                Using SrcConn As New SqlClient.SqlConnection(mSrcSqlConnStr)
+                    Try
+                        SrcConn.Open()
+                    Catch ex As Exception
+                        Log(LogLevel.Minimal, "TABLE SNAPSHOT ERROR:  Error opening the source table connection, {0}", ex)
+                        ' The outer Finally still runs on this early return, so CopyingTables is
+                        ' cleared.
+                        Return False
+                    End Try
 
-                Dim DstConn As New SqlClient.SqlConnection(mDstSqlConnStr)
-                Try
-                    DstConn.Open()
-                Catch ex As Exception
-                    Log(LogLevel.Minimal, "TABLE SNAPSHOT ERROR:  Error opening the destination table connection, {0}", ex)
-                    Return False
-                End Try
+                    Using DstConn As New SqlClient.SqlConnection(mDstSqlConnStr)
+                        Try
+                            DstConn.Open()
+                        Catch ex As Exception
+                            Log(LogLevel.Minimal, "TABLE SNAPSHOT ERROR:  Error opening the destination table connection, {0}", ex)
+                            Return False
+                        End Try
 
-                ' Loop through our tables until they've all been copied
-                For Each TableName In mTableNames
-                    ' Copy the table content, and check the return status
-                    If GetTableSnapshot(SrcConn, DstConn, TableName) Then
-                        ' The table copy succeeded
-                    Else
-                        ' The table copy failed.  Update our count and log the error
-                        ErrCount += 1
+                        ' Loop through our tables until they've all been copied
+                        For Each TableName In mTableNames
+                            ' Copy the table content, and check the return status
+                            If GetTableSnapshot(SrcConn, DstConn, TableName) Then
+                                ' The table copy succeeded
+                            Else
+                                ' The table copy failed.  Update our count and log the error
+                                ErrCount += 1
 
-                        ' One failed table does not stop the remaining tables from being copied.
-                        Log(LogLevel.Normal, "Failed to Copy Table: {0}", TableName)
-                    End If
-                Next
+                                ' One failed table does not stop the remaining tables from being copied.
+                                Log(LogLevel.Normal, "Failed to Copy Table: {0}", TableName)
+                            End If
+                        Next
+                    End Using
+                End Using
             End SyncLock
 
             ' Check the status of our error count

@@ -53,8 +53,7 @@ Public Class EmailSender
 
         Try
             ' Build and send the email
-            Dim SmtpClient As SmtpClient = CurrentState.CreateSmtpClient()
-            Using Message As MailMessage = CurrentState.CreateMailMessage()
+            Using SmtpClient As SmtpClient = CurrentState.CreateSmtpClient(), Message As MailMessage = CurrentState.CreateMailMessage()
 
                 ' Send the email message now.
                 Try

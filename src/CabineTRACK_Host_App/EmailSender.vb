@@ -41,8 +41,7 @@ Public Class EmailSender
 
         If job IsNot Nothing Then
             Try
-                Dim SmtpMail As SmtpClient = job.CreateSmtpClient()
-                Using Mail As MailMessage = job.CreateMailMessage()
+                Using SmtpMail As SmtpClient = job.CreateSmtpClient(), Mail As MailMessage = job.CreateMailMessage()
                     Try
                         SmtpMail.Send(Mail)
                     Catch ex As Exception

@@ -196,7 +196,8 @@ Public Class MinToSysTrayMgr
             components.Text = InstalledForm.Text & ""
         End If
 
-        components.Visible = EnabledOnInstall
+        _enabled = EnabledOnInstall
+        components.Visible = _enabled
 
         ' A form that is already minimized at install time goes straight to the tray.
         If InstalledForm.WindowState = FormWindowState.Minimized Then

@@ -256,15 +256,18 @@ Public Class StationManager
                 Log(LogLevel.Debug, "StationManager.ReceiveComm(); Connection from Station[{0}]: '{1}'", StnInfo.StnConfig.Name, Name)
 
                 ' A station that reconnects keeps its existing controller, which is handed the new
-                ' comm object; only the first connection creates and starts a controller.
-                If StnInfo.StnCtrl IsNot Nothing Then
-                    StnInfo.StnCtrl.SetStationComm(StnComm)
-                Else
+                ' comm object; only the first connection creates and starts a controller. The list
+                ' lock makes the check and the set one step for connections on both ports.
+                SyncLock mStnInfoList
+                    If StnInfo.StnCtrl IsNot Nothing Then
+                        StnInfo.StnCtrl.SetStationComm(StnComm)
+                    Else
 
-                    StnInfo.StnCtrl = New StationControl(StnComm, StnInfo.StnConfig, mDataQueue)
-                    StnInfo.StnCtrl.Start()
+                        StnInfo.StnCtrl = New StationControl(StnComm, StnInfo.StnConfig, mDataQueue)
+                        StnInfo.StnCtrl.Start()
 
-                End If
+                    End If
+                End SyncLock
 
             Else
                 'Close the connection if it does not match a station registered in the database
@@ -566,7 +569,7 @@ Public Class StationManager
             Dim DataPktStr As String = DataPkt.ToString
             ' Only the first 32 characters of the packet text are logged.
             If DataPktStr.Length > 32 Then DataPktStr = DataPktStr.Substring(0, 32)
-            Log(LogLevel.Warning, "StationManager.ManagerOnDataPacketReceived(); Unknown Data Packet '{0}' Object of Type '{1}'", DataPktStr)
+            Log(LogLevel.Warning, "StationManager.ManagerOnDataPacketReceived(); Unknown Data Packet '{0}' Object of Type '{1}'", DataPktStr, DataPkt.GetType().Name)
 
         Catch Ex As Exception
             Log(LogLevel.Warning, "StationManager.ManagerOnDataPacketReceived(): Exception '{0}'.", Ex)

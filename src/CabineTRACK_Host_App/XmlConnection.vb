@@ -172,7 +172,7 @@ Namespace CabineTRACK_Host_App
 
         ''' <summary>
         ''' mName and mRemoteEndPoint are not updated here, so Name and RemoteEndPoint still
-        ''' describe the socket given to the constructor. The old socket is shut down but not
+        ''' describe the socket given to the constructor. The old socket is shut down and
         ''' closed, and a new one is kept only if already connected.
         ''' </summary>
         Public Sub SetSocket(ByVal NewSocket As Socket)
@@ -187,6 +187,7 @@ Namespace CabineTRACK_Host_App
                     mSocket.Shutdown(SocketShutdown.Both)
 
                 End If
+                mSocket.Close()
             End If
 
             ' Non-nothing socket passed in?
@@ -498,6 +499,13 @@ Namespace CabineTRACK_Host_App
                                 ' Save next data
                                 mPktState.DataBuf.Append(Ch)
                                 mPktState.State = 5
+
+                                ' A one-byte payload is complete with its first byte.
+                                If mPktState.DataBuf.Length = mPktState.DataLen Then
+                                    mPktState.RxPkt.Payload = mPktState.DataBuf.ToString
+                                    ProcessRxPacket(mPktState.RxPkt)
+                                    mPktState.Reset()
+                                End If
 
                             End If
 

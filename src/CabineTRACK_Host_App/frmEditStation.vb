@@ -102,13 +102,14 @@ Public Class frmEditStation
             Me.EnableAliasCheckBox.Checked = False
             Me.AliasPanel.Enabled = False
 
-            ' Created here so the alias has a validator if the box is ticked later.
+            ' Created and linked to OK here so the alias has a validator if the box is ticked later.
             validatorAlias = Windows.Forms.FormValidator.Create
             Windows.Forms.FormValidator.AddSimpleExpressionValidationAndControlError(validatorAlias,
                                                                                      Me.AliasNameTextBox,
                                                                                      sc.StationAlias,
                                                                                      My.Resources.STATION_NAME,
                                                                                      True)
+            AddHandler validatorAlias.ControlValidated, AddressOf UpdateOKEnabled
         End If
     End Sub
 
@@ -152,6 +153,11 @@ Public Class frmEditStation
             ' on checking.
             If Not validatorAlias.IsValid() Then
                 Dim reply As DialogResult = MessageBox.Show(My.Resources.STATION_ALIAS_EMPTY, My.Resources.WARNING_TITLE, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                ' Yes saves the station without an alias; No goes back to the alias box.
+                If reply = DialogResult.Yes Then
+                    Me.EnableAliasCheckBox.Checked = False
+                    Return True
+                End If
                 Dim x As Boolean = Me.AliasNameTextBox.Focus()
                 Return False
             End If
@@ -190,6 +196,8 @@ Public Class frmEditStation
             ' Dropping the validator stops the alias from being checked and from toggling OK.
             RemoveHandler validatorAlias.ControlValidated, AddressOf UpdateOKEnabled
             validatorAlias = Nothing
+            ' OK follows the other fields again.
+            Me.OkButton.Enabled = _ConfigValidator.IsValid()
         End If
     End Sub
 End Class

@@ -145,10 +145,8 @@ Public Class frmEditStations
         blnStationSelected = (LvwStations.SelectedItems.Count > 0)
 
         ' enable/disable the menu items according to whether or not any Station is selected
-        CmiEdit.Enabled = BtnEdit.Enabled
+        CmiEdit.Enabled = blnStationSelected
         CmiNew.Enabled = True
-        ' The Edit entry follows BtnEdit, so UpdateButtonState must have run for the current
-        ' selection before the menu opens.
         CmiDelete.Enabled = blnStationSelected
         CmiEnabled.Enabled = blnStationSelected
         CmiEnabled.Visible = False

@@ -238,12 +238,16 @@ Partial Public Class frmMain
         _database.Connect(My.Settings.CabineTRACKSqlConnectionString)
         DBManager2.GetInstance().ConnectionString = My.Settings.RFIDExportSqlConnectionString
         _database.RegisterHost(My.Computer.Name, 0)
-        Logger.AddListener(New DBEventLogger(LogLevel.Error, New TextLogListener(LogLevel.Info)))
+        ' Added once: a re-run after the options dialog would write each entry again.
+        If _eventLogger Is Nothing Then
+            _eventLogger = New DBEventLogger(LogLevel.Error, New TextLogListener(LogLevel.Info))
+            Logger.AddListener(_eventLogger)
+        End If
         UpdateStatusLabel(StatusLabel, "", _database.TestConnection)
 
         ' Without a working connection no watcher is created, and the station list receives no
-        ' events.
-        If _database.TestConnection Then
+        ' events. A watcher set up by an earlier run keeps its handlers and goes on running.
+        If _stationWatcher Is Nothing AndAlso _database.TestConnection Then
             _stationWatcher = SystemManager.GetInstance()
             ' Handlers are attached before Start, so events raised as soon as the watcher starts
             ' are not missed.

@@ -95,6 +95,8 @@ Partial Public Class frmMain
   Private _stationWatcher As SystemManager
 
   Private _snapshotManager As DataSnapshotManager
+
+  Private _eventLogger As DBEventLogger
 #End Region
 
 #Region " Events "

@@ -203,8 +203,7 @@ Public Class frmOptions
         Try
             ' An empty or malformed address makes the MailMessage constructor throw, and the
             ' general handler below catches it.
-            Using msg As New MailMessage(strFrom, strTo, strSubject, strBody)
-                Dim client As New SmtpClient(strServer)
+            Using msg As New MailMessage(strFrom, strTo, strSubject, strBody), client As New SmtpClient(strServer)
                 ' Sends with the current Windows user's credentials.
                 client.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
                 client.Send(msg)

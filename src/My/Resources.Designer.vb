@@ -135,7 +135,7 @@ Namespace My.Resources
             End Get
         End Property
 
-        ''' <summary>The station alias is empty. Enter an alias, or clear the alias box.</summary>
+        ''' <summary>The station alias is empty. Save the station without an alias?</summary>
         Friend ReadOnly Property STATION_ALIAS_EMPTY() As String
             Get
                 Return ResourceManager.GetString("STATION_ALIAS_EMPTY", resourceCulture)

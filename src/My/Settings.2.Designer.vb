@@ -199,7 +199,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver1.example;Initial Catalog=CabineTRACKWork;User Id=appuser;Password=<password>")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver1.example;Initial Catalog=CabineTRACKWork;User Id=appuser")>  _
         Public Property RFIDExportSqlConnectionString() As String
             Get
                 Return CType(Me("RFIDExportSqlConnectionString"),String)
@@ -235,7 +235,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver1.example;Initial Catalog=CabineTRACKWork;User Id=appuser;Password=<password>")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver1.example;Initial Catalog=CabineTRACKWork;User Id=appuser")>  _
         Public Property SnapshotSrcSqlConnectionString() As String
             Get
                 Return CType(Me("SnapshotSrcSqlConnectionString"),String)

@@ -200,7 +200,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver.example;Initial Catalog=CabineTRACKWork;User Id=<db-user>;Password=<db-password>")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver.example;Initial Catalog=CabineTRACKWork;User Id=<db-user>")>  _
         Public Property RFIDExportSqlConnectionString() As String
             Get
                 Return CType(Me("RFIDExportSqlConnectionString"),String)
@@ -236,7 +236,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver.example;Initial Catalog=CabineTRACKWork;User Id=<db-user>;Password=<db-password>")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Data Source=dbserver.example;Initial Catalog=CabineTRACKWork;User Id=<db-user>")>  _
         Public Property SnapshotSrcSqlConnectionString() As String
             Get
                 Return CType(Me("SnapshotSrcSqlConnectionString"),String)
