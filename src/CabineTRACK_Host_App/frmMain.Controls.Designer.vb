@@ -60,8 +60,6 @@ Partial Class frmMain
     Friend WithEvents NoteColumnHeader As System.Windows.Forms.ColumnHeader
     Friend WithEvents IdColumnHeader As System.Windows.Forms.ColumnHeader
     Friend WithEvents ContentPanel As System.Windows.Forms.Panel
-    Friend WithEvents EnableCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents AutoScrollCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents HelpToolTip As System.Windows.Forms.ToolTip
 End Class
 End Namespace

@@ -69,8 +69,8 @@ Partial Class frmMain
         Me.StatusLabel = New System.Windows.Forms.ToolStripStatusLabel()
         Me.TimeLabel = New System.Windows.Forms.ToolStripStatusLabel()
         Me.ContentPanel = New System.Windows.Forms.Panel()
-        Me.AutoScrollCheckBox = New System.Windows.Forms.CheckBox()
-        Me.EnableCheckBox = New System.Windows.Forms.CheckBox()
+        Me.chkMinimizeToSysTray = New System.Windows.Forms.CheckBox()
+        Me.chkKeepWindowOnTop = New System.Windows.Forms.CheckBox()
         Me.HelpToolTip = New System.Windows.Forms.ToolTip(Me._components)
         Me.MainMenuStrip.SuspendLayout()
         Me.MainStatusStrip.SuspendLayout()
@@ -521,34 +521,34 @@ Partial Class frmMain
         '
         Me.ContentPanel.Anchor = CType(EmbeddedResourceReader.ReadInt32(3388), System.Windows.Forms.AnchorStyles)
         Me.ContentPanel.Controls.Add(Me.StationList)
-        Me.ContentPanel.Controls.Add(Me.AutoScrollCheckBox)
-        Me.ContentPanel.Controls.Add(Me.EnableCheckBox)
+        Me.ContentPanel.Controls.Add(Me.chkMinimizeToSysTray)
+        Me.ContentPanel.Controls.Add(Me.chkKeepWindowOnTop)
         Me.ContentPanel.Location = New System.Drawing.Point(EmbeddedResourceReader.ReadInt32(3392), EmbeddedResourceReader.ReadInt32(3396))
         Me.ContentPanel.Name = EmbeddedStringReader.ReadString(8447)
         Me.ContentPanel.Size = New System.Drawing.Size(EmbeddedResourceReader.ReadInt32(3400), EmbeddedResourceReader.ReadInt32(3404))
         Me.ContentPanel.TabIndex = EmbeddedResourceReader.ReadInt32(3408)
         '
-        'AutoScrollCheckBox
+        'chkMinimizeToSysTray
         '
-        Me.AutoScrollCheckBox.Anchor = CType(EmbeddedResourceReader.ReadInt32(3412), System.Windows.Forms.AnchorStyles)
-        Me.AutoScrollCheckBox.AutoSize = EmbeddedResourceReader.ReadInt32(3416) <> 0
-        Me.AutoScrollCheckBox.Location = New System.Drawing.Point(EmbeddedResourceReader.ReadInt32(3420), EmbeddedResourceReader.ReadInt32(3424))
-        Me.AutoScrollCheckBox.Name = EmbeddedStringReader.ReadString(8480)
-        Me.AutoScrollCheckBox.Size = New System.Drawing.Size(EmbeddedResourceReader.ReadInt32(3428), EmbeddedResourceReader.ReadInt32(3432))
-        Me.AutoScrollCheckBox.TabIndex = EmbeddedResourceReader.ReadInt32(3436)
-        Me.AutoScrollCheckBox.Text = EmbeddedStringReader.ReadString(8521)
-        Me.AutoScrollCheckBox.UseVisualStyleBackColor = EmbeddedResourceReader.ReadInt32(3440) <> 0
+        Me.chkMinimizeToSysTray.Anchor = CType(EmbeddedResourceReader.ReadInt32(3412), System.Windows.Forms.AnchorStyles)
+        Me.chkMinimizeToSysTray.AutoSize = EmbeddedResourceReader.ReadInt32(3416) <> 0
+        Me.chkMinimizeToSysTray.Location = New System.Drawing.Point(EmbeddedResourceReader.ReadInt32(3420), EmbeddedResourceReader.ReadInt32(3424))
+        Me.chkMinimizeToSysTray.Name = EmbeddedStringReader.ReadString(8480)
+        Me.chkMinimizeToSysTray.Size = New System.Drawing.Size(EmbeddedResourceReader.ReadInt32(3428), EmbeddedResourceReader.ReadInt32(3432))
+        Me.chkMinimizeToSysTray.TabIndex = EmbeddedResourceReader.ReadInt32(3436)
+        Me.chkMinimizeToSysTray.Text = EmbeddedStringReader.ReadString(8521)
+        Me.chkMinimizeToSysTray.UseVisualStyleBackColor = EmbeddedResourceReader.ReadInt32(3440) <> 0
         '
-        'EnableCheckBox
+        'chkKeepWindowOnTop
         '
-        Me.EnableCheckBox.Anchor = CType(EmbeddedResourceReader.ReadInt32(3444), System.Windows.Forms.AnchorStyles)
-        Me.EnableCheckBox.AutoSize = EmbeddedResourceReader.ReadInt32(3448) <> 0
-        Me.EnableCheckBox.Location = New System.Drawing.Point(EmbeddedResourceReader.ReadInt32(3452), EmbeddedResourceReader.ReadInt32(3456))
-        Me.EnableCheckBox.Name = EmbeddedStringReader.ReadString(8570)
-        Me.EnableCheckBox.Size = New System.Drawing.Size(EmbeddedResourceReader.ReadInt32(3460), EmbeddedResourceReader.ReadInt32(3464))
-        Me.EnableCheckBox.TabIndex = EmbeddedResourceReader.ReadInt32(3468)
-        Me.EnableCheckBox.Text = EmbeddedStringReader.ReadString(8607)
-        Me.EnableCheckBox.UseVisualStyleBackColor = EmbeddedResourceReader.ReadInt32(3472) <> 0
+        Me.chkKeepWindowOnTop.Anchor = CType(EmbeddedResourceReader.ReadInt32(3444), System.Windows.Forms.AnchorStyles)
+        Me.chkKeepWindowOnTop.AutoSize = EmbeddedResourceReader.ReadInt32(3448) <> 0
+        Me.chkKeepWindowOnTop.Location = New System.Drawing.Point(EmbeddedResourceReader.ReadInt32(3452), EmbeddedResourceReader.ReadInt32(3456))
+        Me.chkKeepWindowOnTop.Name = EmbeddedStringReader.ReadString(8570)
+        Me.chkKeepWindowOnTop.Size = New System.Drawing.Size(EmbeddedResourceReader.ReadInt32(3460), EmbeddedResourceReader.ReadInt32(3464))
+        Me.chkKeepWindowOnTop.TabIndex = EmbeddedResourceReader.ReadInt32(3468)
+        Me.chkKeepWindowOnTop.Text = EmbeddedStringReader.ReadString(8607)
+        Me.chkKeepWindowOnTop.UseVisualStyleBackColor = EmbeddedResourceReader.ReadInt32(3472) <> 0
         '
         'frmMain
         '

@@ -76,7 +76,7 @@ Partial Public Class frmMain
             ' equality check ends that round trip after one pass.
             If value <> Me.TopMost Then
                 Me.TopMost = value
-                EnableCheckBox.Checked = Me.TopMost
+                chkKeepWindowOnTop.Checked = Me.TopMost
             End If
         End Set
     End Property
@@ -86,7 +86,7 @@ Partial Public Class frmMain
             Return _minimizeToTrayEnabled
         End Get
         Set(ByVal value As Boolean)
-            ' The same guard as KeepWindowOnTop, against the AutoScrollCheckBox change handler
+            ' The same guard as KeepWindowOnTop, against the chkMinimizeToSysTray change handler
             ' calling back in.
             If value <> _minimizeToTrayEnabled Then
                 _minimizeToTrayEnabled = value
@@ -94,7 +94,7 @@ Partial Public Class frmMain
                 If _minToSysTrayManager IsNot Nothing Then
                     _minToSysTrayManager.Enabled = _minimizeToTrayEnabled
                 End If
-                AutoScrollCheckBox.Checked = MinimizeToSysTray
+                chkMinimizeToSysTray.Checked = MinimizeToSysTray
             End If
         End Set
     End Property
@@ -143,11 +143,11 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub HandleKeepOnTopChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        KeepWindowOnTop = EnableCheckBox.Checked
+        KeepWindowOnTop = chkKeepWindowOnTop.Checked
     End Sub
 
     Private Sub HandleMinimizeToTrayChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        MinimizeToSysTray = AutoScrollCheckBox.Checked
+        MinimizeToSysTray = chkMinimizeToSysTray.Checked
     End Sub
     ''' <summary>
     ''' When a station is added, add it to the list

@@ -136,8 +136,8 @@ Partial Public Class frmMain
     Me.colStationStatus = New System.Windows.Forms.ColumnHeader() With {.Text = "Running", .Width = 90}
     Me.colStationReaderStatus = New System.Windows.Forms.ColumnHeader() With {.Text = "Reader", .Width = 120}
     Me.ContentPanel = New System.Windows.Forms.Panel()
-    Me.EnableCheckBox = New System.Windows.Forms.CheckBox()
-    Me.AutoScrollCheckBox = New System.Windows.Forms.CheckBox()
+    Me.chkKeepWindowOnTop = New System.Windows.Forms.CheckBox()
+    Me.chkMinimizeToSysTray = New System.Windows.Forms.CheckBox()
     Me.StatusBar = New System.Windows.Forms.StatusStrip()
     Me.StatusLabel = New System.Windows.Forms.ToolStripStatusLabel()
     Me.MenuBar.SuspendLayout()
@@ -164,18 +164,18 @@ Partial Public Class frmMain
     Me.StationList.View = System.Windows.Forms.View.Details
     Me.StationList.Name = "StationList"
 
-    Me.EnableCheckBox.Text = "Keep window on top"
-    Me.EnableCheckBox.AutoSize = True
-    Me.EnableCheckBox.Location = New System.Drawing.Point(8, 6)
-    Me.EnableCheckBox.Name = "EnableCheckBox"
-    AddHandler Me.EnableCheckBox.CheckedChanged, AddressOf Me.HandleKeepOnTopChanged
-    Me.AutoScrollCheckBox.Text = "Minimize to system tray"
-    Me.AutoScrollCheckBox.AutoSize = True
-    Me.AutoScrollCheckBox.Location = New System.Drawing.Point(180, 6)
-    Me.AutoScrollCheckBox.Name = "AutoScrollCheckBox"
-    AddHandler Me.AutoScrollCheckBox.CheckedChanged, AddressOf Me.HandleMinimizeToTrayChanged
-    Me.ContentPanel.Controls.Add(Me.EnableCheckBox)
-    Me.ContentPanel.Controls.Add(Me.AutoScrollCheckBox)
+    Me.chkKeepWindowOnTop.Text = "Keep window on top"
+    Me.chkKeepWindowOnTop.AutoSize = True
+    Me.chkKeepWindowOnTop.Location = New System.Drawing.Point(8, 6)
+    Me.chkKeepWindowOnTop.Name = "chkKeepWindowOnTop"
+    AddHandler Me.chkKeepWindowOnTop.CheckedChanged, AddressOf Me.HandleKeepOnTopChanged
+    Me.chkMinimizeToSysTray.Text = "Minimize to system tray"
+    Me.chkMinimizeToSysTray.AutoSize = True
+    Me.chkMinimizeToSysTray.Location = New System.Drawing.Point(180, 6)
+    Me.chkMinimizeToSysTray.Name = "chkMinimizeToSysTray"
+    AddHandler Me.chkMinimizeToSysTray.CheckedChanged, AddressOf Me.HandleMinimizeToTrayChanged
+    Me.ContentPanel.Controls.Add(Me.chkKeepWindowOnTop)
+    Me.ContentPanel.Controls.Add(Me.chkMinimizeToSysTray)
     Me.ContentPanel.Dock = System.Windows.Forms.DockStyle.Bottom
     Me.ContentPanel.Height = 32
     Me.ContentPanel.Name = "ContentPanel"
