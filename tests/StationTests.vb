@@ -130,7 +130,7 @@ Public Class StationTests
         Public Sub New()
             TestDatabase.Execute(Catalog, "INSERT INTO Stations VALUES ('ST1', 'Paint line', '127.0.0.2', NULL); INSERT INTO Stations VALUES ('ST2', 'Inspection', '127.0.0.3', 'INSP')")
             DBManager.GetInstance().Connect(TestDatabase.ConnectionString(Catalog))
-            DBManager2.GetInstance().Connect(TestDatabase.ConnectionString(ExportCatalog))
+            RFIDExportDBManager.GetInstance().Connect(TestDatabase.ConnectionString(ExportCatalog))
             Port = FreePortPair()
             App.Configuration.ListenPort = Port
             AddHandler Watcher.StationAdded, AddressOf OnAdded
@@ -261,12 +261,12 @@ Public Class BackupFileTests
             If Directory.Exists(Path.Combine(folder, old)) Then Directory.Delete(Path.Combine(folder, old), True)
         Next
         DBManager.GetInstance().ConnectionString = down
-        DBManager2.GetInstance().ConnectionString = down
+        RFIDExportDBManager.GetInstance().ConnectionString = down
         App.Configuration.RFIDExportBackupLogStopTime = DateTime.Now.AddDays(1)
         Try
             Dim observation As New TagObservation("<TAGDATA><TAGID>30123456789ABCDEF0123456</TAGID><StationName>ST1</StationName></TAGDATA>")
             Assert.False(DBManager.GetInstance().InsertTagObservation(observation))
-            Assert.False(DBManager2.GetInstance().InsertRFIDExportRecord(New RFIDExportRecord(observation.Timestamp, CType(observation.TagData, CALVENEX96))))
+            Assert.False(RFIDExportDBManager.GetInstance().InsertRFIDExportRecord(New RFIDExportRecord(observation.Timestamp, CType(observation.TagData, CALVENEX96))))
         Finally
             App.Configuration.RFIDExportBackupLogStopTime = New DateTime(2000, 1, 1)
         End Try

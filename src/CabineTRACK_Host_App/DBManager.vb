@@ -7,7 +7,7 @@ Imports RenleTro.Config
 Namespace CabineTRACK_Host_App
 Public Class DBManager
    Inherits RenleTro.Data.SqlConnectionManager
-   Private isConnected As Boolean = True
+   Private connectedAtLastCheck As Boolean = True
    Private ReadOnly logPath As String = IO.Path.GetFullPath(IO.Path.Combine(My.Application.Info.DirectoryPath, My.Settings.DBLogPath))
    Private Shared singleton As DBManager = New DBManager()
    Protected Sub New()
@@ -188,14 +188,14 @@ End Sub
    'Try to connect to the database
    Private Function CheckConnection() As Boolean
       If Not singleton.Connect() Then
-         If isConnected Then
+         If connectedAtLastCheck Then
             Logger.Log(Logger.LogLevel.None, My.Resources.Msg_NoConnectionToDatabase)
          End If
-         isConnected = False
+         connectedAtLastCheck = False
       Else
-         isConnected = True
+         connectedAtLastCheck = True
       End If
-      Return isConnected
+      Return connectedAtLastCheck
 
    End Function
 #Region " Methods for dealing with transaction logging "

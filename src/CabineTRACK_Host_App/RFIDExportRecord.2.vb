@@ -7,7 +7,7 @@ Imports RenleTro.Data
 Namespace CabineTRACK_Host_App
 ''' <summary>
 ''' One tag read ready to save. Each public field feeds one parameter of the insert statement built
-''' in DBManager2.
+''' in RFIDExportDBManager.
 ''' </summary>
 Public Class RFIDExportRecord
 

@@ -516,7 +516,7 @@ Public Class StationManager
 
             'Log the tag observation
             LogTagObservation(TagObs)
-            DBManager2.GetInstance().InsertRFIDExportRecord(TryConvertTagObservationToRFIDExportRecord(TagObs))
+            RFIDExportDBManager.GetInstance().InsertRFIDExportRecord(TryConvertTagObservationToRFIDExportRecord(TagObs))
 
         Catch Ex As Exception
             Log(LogLevel.Warning, "StationManager.OnTagObservation(): Exception '{0}'.", Ex)

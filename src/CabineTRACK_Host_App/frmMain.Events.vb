@@ -236,7 +236,7 @@ Partial Public Class frmMain
 
         _database = DBManager.GetInstance()
         _database.Connect(My.Settings.CabineTRACKSqlConnectionString)
-        DBManager2.GetInstance().ConnectionString = My.Settings.RFIDExportSqlConnectionString
+        RFIDExportDBManager.GetInstance().ConnectionString = My.Settings.RFIDExportSqlConnectionString
         _database.RegisterHost(My.Computer.Name, 0)
         ' Added once: a re-run after the options dialog would write each entry again.
         If _eventLogger Is Nothing Then

@@ -8,13 +8,13 @@ Imports RenleTro.CabineTRACK.CALVENEX
 Imports RenleTro.RFID.EPCglobal
 
 Namespace CabineTRACK_Host_App
-Public Class DBManager2
+Public Class RFIDExportDBManager
     Inherits SqlConnectionManager
 
     ''' <summary>
     ''' Created eagerly when the type first loads. Callers reach it only through GetInstance.
     ''' </summary>
-    Private Shared instance As DBManager2 = New DBManager2()
+    Private Shared instance As RFIDExportDBManager = New RFIDExportDBManager()
 
     Private bLastDBConnectionStatus As Boolean = False
     Private ReadOnly sRFIDExportFilePath As String
@@ -32,8 +32,8 @@ Public Class DBManager2
     ''' <summary>
     ''' Getter for the singleton
     ''' </summary>
-    ''' <returns>The DBManager2 instance</returns>
-    Public Shared Function GetInstance() As DBManager2
+    ''' <returns>The RFIDExportDBManager instance</returns>
+    Public Shared Function GetInstance() As RFIDExportDBManager
         Return instance
     End Function
 

@@ -12,24 +12,24 @@ Namespace CabineTRACK_Host_App
 ''' There is one instance, held in DBManagerInstance. The constructor is protected, and callers get
 ''' the instance through GetInstance.
 ''' </summary>
-Public Class DBManager2
+Public Class RFIDExportDBManager
     Inherits SqlConnectionManager
 
     Protected Sub New()
-        doLoadedDBInsert = True
+        dbInsertEnabled = True
         ' The path is made absolute once, under the application folder, and is never changed
         ' afterwards.
         RFIDExportLogPath = Path.GetFullPath(Path.Combine(My.Application.Info.DirectoryPath, "RFIDExport"))
     End Sub
 
-    Public Shared Function GetInstance() As DBManager2
+    Public Shared Function GetInstance() As RFIDExportDBManager
         Return DBManagerInstance
     End Function
 
 #Region "RFID Export"
     ''' <summary>
     ''' Synchronized runs one insert at a time. This also orders the file writes and the
-    ''' doLoadedDBInsert updates.
+    ''' dbInsertEnabled updates.
     ''' </summary>
     <MethodImpl(MethodImplOptions.Synchronized)> _
     Public Function InsertRFIDExportRecord(ByVal RFIDExport As RFIDExportRecord) As Boolean
@@ -39,7 +39,7 @@ Public Class DBManager2
         RFIDExport.SentDate = DateTime.Now
 
         ' Trace output is written whatever the database result, but only while the current time is
-        ' before RFIDTraceEndDate.
+        ' before RFIDExportBackupLogStopTime.
         If Date.Compare(DateTime.Now, App.Configuration.RFIDExportBackupLogStopTime) < 0 Then
             WriteRFIDExportToTraceFile(RFIDExport)
         End If
@@ -103,14 +103,14 @@ Public Class DBManager2
     ''' </summary>
     Private Function isDBEnabled() As Boolean
         If Not DBManagerInstance.IsEnabled Then
-            If (doLoadedDBInsert) Then
+            If (dbInsertEnabled) Then
                 Log(LogLevel.Info, "DB access disabled")
             End If
-            doLoadedDBInsert = False
+            dbInsertEnabled = False
         Else
-            doLoadedDBInsert = True
+            dbInsertEnabled = True
         End If
-        Return doLoadedDBInsert
+        Return dbInsertEnabled
     End Function
 
     Private Sub WriteRFIDExportToTraceFile(ByVal RFIDExport As RFIDExportRecord)
@@ -140,9 +140,9 @@ Public Class DBManager2
 #Region "Private valuables"
     ''' <summary>The export insert; {0} takes the 16 values in the order that InsertRFIDExportRecord builds them.</summary>
     Private Const InsertRFIDExportStatement As String = "INSERT INTO RFIDExport (MfrCode, PlantCode, StationId, ShiftDate, Shift, SerialNumber, TimeStamp, RecordType, ReadLocation, ItemNumber, GroupId, Code1, Code2, Flag1, UserId, SentDate) VALUES ({0})"
-    Private doLoadedDBInsert As Boolean
+    Private dbInsertEnabled As Boolean
     Private ReadOnly RFIDExportLogPath As String
-    Private Shared DBManagerInstance As DBManager2 = New DBManager2()
+    Private Shared DBManagerInstance As RFIDExportDBManager = New RFIDExportDBManager()
 #End Region
 End Class
 End Namespace
