@@ -54,7 +54,7 @@ Namespace App
 
                 If mApp.MainForm.InvokeRequired Then
 
-                    Dim dummy As Object = mApp.MainForm.Invoke(New MethodInvoker(AddressOf ActivateMainForm))
+                    mApp.MainForm.Invoke(New MethodInvoker(AddressOf ActivateMainForm))
 
                 Else
 
@@ -98,9 +98,7 @@ Namespace App
 
             ' Affinity is a bit mask with one bit per processor; mask 3 allows processors 0 and 1.
             ' A bit for a processor the machine lacks makes the assignment throw.
-            Dim lnCode As IntPtr = New IntPtr(EmbeddedResourceReader.ReadInt32(32))
-
-            cp.ProcessorAffinity = lnCode
+            cp.ProcessorAffinity = New IntPtr(EmbeddedResourceReader.ReadInt32(32))
 
             Return MyBase.OnInitialize(commandLineArgs)
 
@@ -133,9 +131,7 @@ Namespace App
 
             ' The message box is always shown first. The base result decides whether the
             ' application keeps running.
-            Dim h As Boolean = MyBase.OnUnhandledException(e)
-
-            Return h
+            Return MyBase.OnUnhandledException(e)
 
         End Function
 
