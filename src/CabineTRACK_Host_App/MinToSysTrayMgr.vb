@@ -5,7 +5,7 @@ Namespace CabineTRACK_Host_App
 ''' </summary>
 Public Class MinToSysTrayMgr
 #Region "Member Variables"
-    Private components As System.Windows.Forms.NotifyIcon
+    Private TrayIcon As System.Windows.Forms.NotifyIcon
 
     Private SysTrayMenu As System.Windows.Forms.ContextMenuStrip
     Private InstalledForm As System.Windows.Forms.Form
@@ -37,27 +37,26 @@ Public Class MinToSysTrayMgr
 
         ' The bold item marks the default action, which matches what a double-click on the icon
         ' does.
-        Dim MaximizeMenuItem As ToolStripMenuItem = New ToolStripMenuItem("", Nothing, New System.EventHandler(AddressOf Me.ShowMainWindow), "")
-        Dim old_font As Font = MaximizeMenuItem.Font
-        MaximizeMenuItem.Font = New Font(old_font, FontStyle.Bold)
-        SysTrayMenu.Items.Add(MaximizeMenuItem)
+        Dim ShowMenuItem As ToolStripMenuItem = New ToolStripMenuItem("", Nothing, New System.EventHandler(AddressOf Me.ShowMainWindow), "")
+        ShowMenuItem.Font = New Font(ShowMenuItem.Font, FontStyle.Bold)
+        SysTrayMenu.Items.Add(ShowMenuItem)
 
         SysTrayMenu.Items.Add("", Nothing, New System.EventHandler(AddressOf Me.HideMainWindow))
         SysTrayMenu.Items.Add(New System.Windows.Forms.ToolStripSeparator)
         SysTrayMenu.Items.Add("", Nothing, New System.EventHandler(AddressOf Me.ExitApplication))
 
 
-        components = New System.Windows.Forms.NotifyIcon()
+        TrayIcon = New System.Windows.Forms.NotifyIcon()
         '==================================================================================================================
 
         'setup other system tray properties
-        components.Visible = False
+        TrayIcon.Visible = False
 
         'setup the context menu
-        components.ContextMenuStrip = Me.SysTrayMenu
+        TrayIcon.ContextMenuStrip = Me.SysTrayMenu
 
         'setup handlers
-        AddHandler components.DoubleClick, AddressOf New_MouseDoubleClick
+        AddHandler TrayIcon.DoubleClick, AddressOf TrayIcon_DoubleClick
     End Sub
 
     Public Sub New(ByVal Form As System.Windows.Forms.Form, Optional ByVal Enabled As Boolean = True)
@@ -98,7 +97,7 @@ Public Class MinToSysTrayMgr
                 _enabled = NewValue
                 ' Disabling also brings back a hidden form. Without that, the form would be left
                 ' invisible with no icon to restore it.
-                components.Visible = _enabled
+                TrayIcon.Visible = _enabled
 
                 If _enabled Then
                     If FormIsMinimized Then
@@ -114,37 +113,37 @@ Public Class MinToSysTrayMgr
 
     Public Property BalloonTipIcon() As ToolTipIcon
         Get
-            Return components.BalloonTipIcon
+            Return TrayIcon.BalloonTipIcon
         End Get
         Set(ByVal value As ToolTipIcon)
-            components.BalloonTipIcon = value
+            TrayIcon.BalloonTipIcon = value
         End Set
     End Property
 
     Public Property BalloonTipText() As String
         Get
-            Return components.BalloonTipText
+            Return TrayIcon.BalloonTipText
         End Get
         Set(ByVal value As String)
-            components.BalloonTipText = value
+            TrayIcon.BalloonTipText = value
         End Set
     End Property
 
-    Public Property BallonTipTitle() As String
+    Public Property BalloonTipTitle() As String
         Get
-            Return components.BalloonTipTitle
+            Return TrayIcon.BalloonTipTitle
         End Get
         Set(ByVal value As String)
-            components.BalloonTipTitle = value
+            TrayIcon.BalloonTipTitle = value
         End Set
     End Property
 
     Public Property Icon() As Icon
         Get
-            Return components.Icon
+            Return TrayIcon.Icon
         End Get
         Set(ByVal value As Icon)
-            components.Icon = value
+            TrayIcon.Icon = value
         End Set
     End Property
 
@@ -168,10 +167,10 @@ Public Class MinToSysTrayMgr
 
     Public Property Text() As String
         Get
-            Return components.Text
+            Return TrayIcon.Text
         End Get
         Set(ByVal NewText As String)
-            components.Text = NewText
+            TrayIcon.Text = NewText
         End Set
     End Property
 #End Region
@@ -189,15 +188,15 @@ Public Class MinToSysTrayMgr
         AddHandler InstalledForm.SizeChanged, AddressOf Me.InstalledForm_SizeChanged
 
         ' An icon or text set before Install is kept. The form's values only fill in blanks.
-        If components.Icon Is Nothing Then components.Icon = InstalledForm.Icon
+        If TrayIcon.Icon Is Nothing Then TrayIcon.Icon = InstalledForm.Icon
 
-        If String.IsNullOrEmpty(components.Text) Then
+        If String.IsNullOrEmpty(TrayIcon.Text) Then
             ' Concatenating with "" turns Nothing into an empty string.
-            components.Text = InstalledForm.Text & ""
+            TrayIcon.Text = InstalledForm.Text & ""
         End If
 
         _enabled = EnabledOnInstall
-        components.Visible = _enabled
+        TrayIcon.Visible = _enabled
 
         ' A form that is already minimized at install time goes straight to the tray.
         If InstalledForm.WindowState = FormWindowState.Minimized Then
@@ -210,7 +209,7 @@ Public Class MinToSysTrayMgr
     Public Sub Uninstall()
         ' Clearing _enabled turns later HideForm calls and SizeChanged handling into no-ops.
         _enabled = False
-        components.Visible = False
+        TrayIcon.Visible = False
 
         If InstalledForm IsNot Nothing Then
             ' AddressOf Me.X matches the delegates added in Install, so these removals detach
@@ -238,7 +237,7 @@ Public Class MinToSysTrayMgr
 
         'this takes care of the logic that determines whether or not to keep
         'the system tray icon around while the form is shown:
-        components.Visible = _enabled AndAlso (Not _hide_icon_on_show)
+        TrayIcon.Visible = _enabled AndAlso (Not _hide_icon_on_show)
     End Sub
 
     ''' <summary>
@@ -262,23 +261,23 @@ Public Class MinToSysTrayMgr
 
         ' While the form is hidden, the icon is the only way back, so it is shown whenever the
         ' manager is enabled.
-        components.Visible = _enabled
+        TrayIcon.Visible = _enabled
     End Sub
 
     ''' <summary>
     ''' Timeout is in milliseconds. NotifyIcon throws for a negative value.
     ''' </summary>
     Public Sub ShowBalloonTip(ByVal Timeout As Int32)
-        components.ShowBalloonTip(Timeout)
+        TrayIcon.ShowBalloonTip(Timeout)
     End Sub
 
     Public Sub ShowBalloonTip(ByVal Timeout As Int32, ByVal TipTitle As String, ByVal TipText As String, ByVal TipIcon As ToolTipIcon)
-        components.ShowBalloonTip(Timeout, TipTitle, TipText, TipIcon)
+        TrayIcon.ShowBalloonTip(Timeout, TipTitle, TipText, TipIcon)
     End Sub
 #End Region
 
 #Region "Event Handlers"
-    Private Sub New_MouseDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TrayIcon_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
         ShowForm()
     End Sub
 
@@ -306,7 +305,7 @@ Public Class MinToSysTrayMgr
         If Not sender Is InstalledForm Then Exit Sub
         If Not _enabled Then Exit Sub
 
-        Select Case CType(InstalledForm.WindowState, System.Windows.Forms.FormWindowState)
+        Select Case InstalledForm.WindowState
             Case FormWindowState.Minimized
                 ' The form is hidden only while it sits in the tray. It is the marker that stops
                 ' Show and Hide from re-entering each other through SizeChanged.
@@ -341,7 +340,7 @@ Public Class MinToSysTrayMgr
             Uninstall()
             ' Disposed now: under Mono its finalizer, run after the display is closed, fails or
             ' never ends, and the process does not exit.
-            components.Dispose()
+            TrayIcon.Dispose()
         End If
     End Sub
 #End Region

@@ -47,7 +47,7 @@ Public Class frmOptions
 
     Private Sub btnTestCabineTRACKDbConnStr_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TestCabineTrackDbConnStrButton.Click
         Me.TestCabineTrackDbConnStrButton.Enabled = False
-        Call btnTest_Click()
+        Call TestCabineTrackDbConnStr()
         Me.TestCabineTrackDbConnStrButton.Enabled = True
 
     End Sub
@@ -75,7 +75,7 @@ Public Class frmOptions
         ' Settings are written and the form is closed only when SaveSelectedOptions returns True.
         If (SaveSelectedOptions()) Then
 
-            Call PopulateEmailSettingsOntoControls()
+            Call SaveSettingsFromControls()
 
             Me.Close()
         End If
@@ -127,7 +127,7 @@ Public Class frmOptions
     End Function
 
 
-    Private Sub PopulateEmailSettingsOntoControls()
+    Private Sub SaveSettingsFromControls()
         My.Settings.CabineTRACKSqlConnectionString = Me.CabineTrackDbConnStrTextBox.Text.Trim()
         My.Settings.RFIDExportSqlConnectionString = Me.RfidExportDbConnStrTextBox.Text.Trim()
         My.Settings.SnapshotSrcSqlConnectionString = Me.SnapshotSrcConnStrTextBox.Text.Trim()
@@ -142,7 +142,7 @@ Public Class frmOptions
     End Sub
 
 
-    Private Sub btnTest_Click()
+    Private Sub TestCabineTrackDbConnStr()
         Dim strNewConnStr As String = Me.CabineTrackDbConnStrTextBox.Text.Trim()
 
         If VerifyDbConnection(strNewConnStr) Then
