@@ -197,7 +197,7 @@ Public Class StationManager
                     Try
 
                         'Start accepting a new socket
-                        Dim IAR As IAsyncResult = Listener.BeginAcceptSocket(New AsyncCallback(AddressOf mTcpListener_AsyncCallback), mTcpListener)
+                        Listener.BeginAcceptSocket(New AsyncCallback(AddressOf mTcpListener_AsyncCallback), mTcpListener)
 
                     Catch Ex As Exception
                         Log(LogLevel.Warning, "StationManager.mTcpListener_AsyncCallback: Exception during negotiation '{0}'.", Ex)
@@ -230,7 +230,7 @@ Public Class StationManager
                     Try
 
                         'Start accepting a new session
-                        Dim IAR As IAsyncResult = Listener.BeginAcceptSession(New AsyncCallback(AddressOf mNAAPListener_AsyncCallback), Listener)
+                        Listener.BeginAcceptSession(New AsyncCallback(AddressOf mNAAPListener_AsyncCallback), Listener)
 
                     Catch Ex As Exception
                         Log(LogLevel.Warning, "StationManager.mNAAPListener_AsyncCallback: Exception during negotiation '{0}'.", Ex)
@@ -609,8 +609,7 @@ Public Class StationManager
         If TagObs Is Nothing Then Return Nothing
 
         Try
-            Dim CALVENEX96 As CALVENEX96 = TryCast(TagObs.TagData, CALVENEX96)
-            Dim ExportRecord As RFIDExportRecord = New RFIDExportRecord(TagObs.Timestamp, CALVENEX96)
+            Dim ExportRecord As RFIDExportRecord = New RFIDExportRecord(TagObs.Timestamp, TryCast(TagObs.TagData, CALVENEX96))
 
             ExportRecord.ReadLocation = ComposeReadLocation(TagObs)
             ExportRecord.RecordType = TagObs.ObsTypeAsChar
@@ -749,23 +748,22 @@ Public Class StationManager
 
         If App.Configuration.Email_Enabled Then
             Dim Str As New Text.StringBuilder
-            Dim Str1 As Text.StringBuilder
 
-            Str1 = Str.AppendLine("Station status has been modified.")
+            Str.AppendLine("Station status has been modified.")
 
-            Str1 = Str.AppendLine()
-            Str1 = Str.AppendLine("Station name: " & StnStatusEvent.StnConfig.Name)
-            Str1 = Str.AppendLine("Station description: " & StnStatusEvent.StnConfig.Description)
-            Str1 = Str.AppendLine()
+            Str.AppendLine()
+            Str.AppendLine("Station name: " & StnStatusEvent.StnConfig.Name)
+            Str.AppendLine("Station description: " & StnStatusEvent.StnConfig.Description)
+            Str.AppendLine()
             ' A leading "*" marks each field that changed; the space keeps unchanged lines aligned
             ' with the marked ones.
-            Str1 = Str.AppendLine(CStr(IIf(StnStatusEvent.IsOnLineChanged, "*", " ")) & "Station connection: " & CStr(IIf(StnStatusEvent.NewStatus.IsOnLine, "On line", "Off line")))
-            Str1 = Str.AppendLine(CStr(IIf(StnStatusEvent.IsEnabledChanged, "*", " ")) & "Station state: " & CStr(IIf(StnStatusEvent.NewStatus.IsEnabled, "Enabled", "Disabled")))
-            Str1 = Str.AppendLine(CStr(IIf(StnStatusEvent.IsRunningChanged, "*", " ")) & "Station activity: " & CStr(IIf(StnStatusEvent.NewStatus.IsRunning, "Running", "Stopped")))
-            Str1 = Str.AppendLine(CStr(IIf(StnStatusEvent.ReaderOnLineChanged, "*", " ")) & "Reader connection: " & CStr(IIf(StnStatusEvent.NewStatus.ReaderIsOnLine, "On line", "Off line")))
-            Str1 = Str.AppendLine()
-            Str1 = Str.AppendLine(Date.Now.ToString)
-            Dim DR As Boolean = EmailSender.SendNotification(Str.ToString)
+            Str.AppendLine(CStr(IIf(StnStatusEvent.IsOnLineChanged, "*", " ")) & "Station connection: " & CStr(IIf(StnStatusEvent.NewStatus.IsOnLine, "On line", "Off line")))
+            Str.AppendLine(CStr(IIf(StnStatusEvent.IsEnabledChanged, "*", " ")) & "Station state: " & CStr(IIf(StnStatusEvent.NewStatus.IsEnabled, "Enabled", "Disabled")))
+            Str.AppendLine(CStr(IIf(StnStatusEvent.IsRunningChanged, "*", " ")) & "Station activity: " & CStr(IIf(StnStatusEvent.NewStatus.IsRunning, "Running", "Stopped")))
+            Str.AppendLine(CStr(IIf(StnStatusEvent.ReaderOnLineChanged, "*", " ")) & "Reader connection: " & CStr(IIf(StnStatusEvent.NewStatus.ReaderIsOnLine, "On line", "Off line")))
+            Str.AppendLine()
+            Str.AppendLine(Date.Now.ToString)
+            EmailSender.SendNotification(Str.ToString)
 
         End If
 

@@ -35,7 +35,7 @@ Namespace CabineTRACK_Host_App
         End Sub
 
         Public Overrides Function ToString() As String
-            Dim RtnStr As String = String.Format(
+            Return String.Format(
                 "Online: {0}, " &
                       "Enabled: {1}, " &
                       "Running: {2}, " &
@@ -44,7 +44,6 @@ Namespace CabineTRACK_Host_App
                       If(Me.IsEnabled = True, "Yes", "No"),
                       If(Me.IsRunning = True, "Yes", "No"),
                       If(Me.ReaderIsOnLine = True, "Yes", "No"))
-            Return RtnStr
         End Function
 
         ''' <summary>
@@ -228,7 +227,7 @@ Namespace CabineTRACK_Host_App
             Logger.Add(RenleTro.Logger.LogLevel.Warning, "Host Application System Manager shut down started...")
 
             mStnMgr.Stop()
-            Dim Result = mStnMgr.WaitForExit(DO_NOT_WAIT)
+            mStnMgr.WaitForExit(DO_NOT_WAIT)
 
         End Sub
 

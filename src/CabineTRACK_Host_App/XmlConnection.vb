@@ -237,7 +237,7 @@ Namespace CabineTRACK_Host_App
                     If mSocket.Connected = True Then
 
                         ' Yes, set receive timeout
-                        mSocket.ReceiveTimeout = CInt(TimeSpan.FromMilliseconds(WAKEUP_INTERVAL_MS).TotalMilliseconds)
+                        mSocket.ReceiveTimeout = WAKEUP_INTERVAL_MS
 
                         ' Create ping send timer
                         mTxPingTimer = New StartStopTimer(New TimerCallback(AddressOf TxPing), _

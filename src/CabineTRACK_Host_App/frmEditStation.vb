@@ -123,7 +123,7 @@ Public Class frmEditStation
                 If (newName <> s.Name) = False Then
                     Dim msg As String = String.Format(My.Resources.EDIT_STATION_EXIST_MESSAGE, newName)
 
-                    Dim result As DialogResult = MessageBox.Show(msg, My.Resources.WARNING_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show(msg, My.Resources.WARNING_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return False
                 End If
             Next
@@ -158,7 +158,7 @@ Public Class frmEditStation
                     Me.EnableAliasCheckBox.Checked = False
                     Return True
                 End If
-                Dim x As Boolean = Me.AliasNameTextBox.Focus()
+                Me.AliasNameTextBox.Focus()
                 Return False
             End If
         End If

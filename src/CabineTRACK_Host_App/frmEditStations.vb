@@ -54,9 +54,8 @@ Public Class frmEditStations
         ' The order is saved on every close path, including the Close button and Escape.
         ' StnViewOrderChanged and AnyChange are therefore only meaningful after the dialog has
         ' closed.
-        Dim blnReturn As Boolean
         ' Detect any change in the station order so that the new order gets saved
-        blnReturn = DetectStationOrderChange()
+        DetectStationOrderChange()
     End Sub
 
     Private Sub lvwStations_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LvwStations.Click
@@ -77,36 +76,30 @@ Public Class frmEditStations
         ' click even when activation comes from the keyboard.
         lvitmHit = LvwStations.HitTest(_intClickedX, _intClickedY)
         If Not lvitmHit Is Nothing Then
-            Dim blnReturn As Boolean
-            blnReturn = EditStation()
+            EditStation()
         End If
     End Sub
 
     Private Sub lvwStations_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles LvwStations.KeyDown
-        Dim k As Keys
-        k = e.KeyCode
-
-        Select Case CInt(k)
+        Select Case e.KeyCode
             Case Keys.Enter
                 EditStation()
                 ' The key press is consumed here so the Enter that opened the editor is not
                 ' processed further by the list.
                 e.SuppressKeyPress = True ' this tells the base control not to send this key to its base
             Case Keys.Insert
-                Dim blnAdded As Boolean
-                blnAdded = AddStation()
+                AddStation()
             Case Keys.Delete
                 DeleteStation()
             Case Keys.Up
                 ' move the station up only if the ctrl key is pressed
-                If CInt(e.Modifiers And Keys.Control) <> CInt(Keys.None) Then
-                    Dim blnMoved As Boolean
-                    blnMoved = MoveStationUp()
+                If (e.Modifiers And Keys.Control) <> Keys.None Then
+                    MoveStationUp()
                     e.SuppressKeyPress = True ' this tells the base control not to send this key to its base
                 End If
             Case Keys.Down
                 ' move the station down only if the ctrl key is pressed
-                If CInt(e.Modifiers And Keys.Control) <> CInt(Keys.None) Then
+                If (e.Modifiers And Keys.Control) <> Keys.None Then
                     MoveStationDown()
                     e.SuppressKeyPress = True ' this tells the base control not to send this key to its base
                 End If
@@ -114,13 +107,11 @@ Public Class frmEditStations
     End Sub
 
     Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnEdit.Click
-        Dim blnReturn As Boolean
-        blnReturn = EditStation()
+        EditStation()
     End Sub
 
     Private Sub btnNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnNew.Click
-        Dim blnReturn As Boolean
-        blnReturn = AddStation()
+        AddStation()
     End Sub
 
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnDelete.Click
@@ -128,13 +119,11 @@ Public Class frmEditStations
     End Sub
 
     Private Sub btnMoveUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMoveUp.Click
-        Dim blnReturn As Boolean
-        blnReturn = MoveStationUp()
+        MoveStationUp()
     End Sub
 
     Private Sub btnMoveDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMoveDown.Click
-        Dim blnReturn As Boolean
-        blnReturn = MoveStationDown()
+        MoveStationDown()
     End Sub
 
     Private Sub mnuStationGrid_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MnuStationGrid.Opening
@@ -168,23 +157,19 @@ Public Class frmEditStations
     End Sub
 
     Private Sub cmiDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmiDelete.Click
-        Dim blnReturn As Boolean
-        blnReturn = DeleteStation()
+        DeleteStation()
     End Sub
 
     Private Sub cmiNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmiNew.Click
-        Dim blnReturn As Boolean
-        blnReturn = AddStation()
+        AddStation()
     End Sub
 
     Private Sub cmiMoveUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmiMoveUp.Click
-        Dim blnReturn As Boolean
-        blnReturn = MoveStationUp()
+        MoveStationUp()
     End Sub
 
     Private Sub cmiMoveDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmiMoveDown.Click
-        Dim blnReturn As Boolean
-        blnReturn = MoveStationDown()
+        MoveStationDown()
     End Sub
 
 
@@ -490,8 +475,7 @@ Public Class frmEditStations
             Return False
         End If
 
-        Dim blnReturn As Boolean
-        blnReturn = SwapStations(intSelIndex, intSelIndex + 1)
+        SwapStations(intSelIndex, intSelIndex + 1)
         UpdateButtonState()
         Return True
     End Function
@@ -550,7 +534,7 @@ Public Class frmEditStations
         ' For the grid order A, B, this gives "A" & vbTab & "B", the form BuildStationList splits
         ' on load.
         strOrder = String.Join(vbTab, lstNames.ToArray())
-        ' The session is written only when the joined string differs from what was loaded. A saved
+        ' The setting is written only when the joined string differs from what was loaded. A saved
         ' list with empty entries or names of deleted stations counts as a change and is
         ' rewritten.
         If strOrder <> My.Settings.StationViewOrder Then

@@ -107,7 +107,7 @@ Partial Public Class frmMain
         Dim frm As frmEditStations
         frm = New frmEditStations
         Try
-            Dim result = frm.ShowDialog
+            frm.ShowDialog()
             If frm.StnViewOrderChanged Then
                 ReloadStationList()
             End If
