@@ -146,7 +146,7 @@ Public Class StationManager
         mNAAPListener.Listen()
         mNAAPListener.BeginAcceptSession(New AsyncCallback(AddressOf mNAAPListener_AsyncCallback), mNAAPListener)
 
-        ' Raw sockets use the next port after the session listener; with ListenerPort 5000 they
+        ' Raw sockets use the next port after the session listener; with ListenPort 5000 they
         ' arrive on 5001.
         mTcpListener = New TcpListener(System.Net.IPAddress.Any, CInt(App.Configuration.ListenPort) + 1)
         mTcpListener.Start()
